@@ -67,6 +67,9 @@ namespace TorroRo
 
 		#region Construction
 
+		// Channel ids, at the same positions as their channels in InnerList.
+		private ArrayList m_Keys;
+
 		public CFdtChannelCollection()
 		{
 			m_Keys = new ArrayList();

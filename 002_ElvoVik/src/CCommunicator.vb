@@ -362,9 +362,11 @@ Public Class CCommunicator
             m_TransactionReqQueue.Enqueue(request)
 
             ' The request is queued before the running flag is checked, so a server loop still
-            ' running picks it up. A new thread is started only while the flag is False, and
-            ' AcyclicTransactionServer itself sets and clears the flag.
+            ' running picks it up. A new thread is started only while the flag is False; the flag
+            ' is set here, before the start, so a request right behind this one starts no second
+            ' server, and AcyclicTransactionServer clears it.
             If Not m_AcyclicCommThreadRunning Then
+                m_AcyclicCommThreadRunning = True
 
                 '*** ... and if not, start an acyclic communication thread
                 m_AcyclicCommThread = New Thread(AddressOf Me.AcyclicTransactionServer)
@@ -566,7 +568,7 @@ Public Class CCommunicator
 
                 blnResult = True
 
-                strMsg = "InvokeId = " & m_ConnectReqInvokeId & vbNewLine & _
+                strMsg = "InvokeId = " & m_DisconnectReqInvokeId & vbNewLine & _
                          "Fieldbusframe: " & vbNewLine & strDiscRespTelegram
             Else
                 'SYSALIXComm returned an error: Return a communication error.
@@ -579,7 +581,7 @@ Public Class CCommunicator
                 '*** Trace the error
                 m_DtmContext.Tracer.TraceError(MethodBase.GetCurrentMethod, errMsg, True)
                 blnResult = False
-                strMsg = "InvokeId = " & m_ConnectReqInvokeId & vbNewLine & _
+                strMsg = "InvokeId = " & m_DisconnectReqInvokeId & vbNewLine & _
                          "Fieldbusframe: " & vbNewLine & strDiscRespTelegram
             End If
 
@@ -890,7 +892,7 @@ Public Class CCommunicator
 
         Try
             'read command 0
-            readCmd0Req = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 14033, _
+            readCmd0Req = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 14033, _
             29, 192, 0, "")
 
             '*** Reset flag for a response from the SYSALIX-Adapter
@@ -957,23 +959,23 @@ Public Class CCommunicator
             'Else the Device is in AcyState and will Not answer command0
             'Fall back to a sequence of single reads
 
-            readReq(0) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 14002, _
+            readReq(0) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 14002, _
              33, 192, 0, "")
 
-            readReq(1) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 14000, _
+            readReq(1) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 14000, _
                 33, 192, 0, "")
 
-            readReq(2) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 14016, _
+            readReq(2) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 14016, _
              33, 192, 0, "")
 
-            readReq(3) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 14015, _
+            readReq(3) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 14015, _
              33, 192, 0, "")
 
-            readReq(4) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 14014, _
+            readReq(4) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 14014, _
              33, 192, 0, "")
 
             'Read out objectno 0x7F04
-            readReq(5) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_HART_CMD, 32516, _
+            readReq(5) = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.STANDARD_REQUEST, 32516, _
                         29, 192, 0, "")
 
             ' The six reads run in array order and their data is concatenated into one command
@@ -1257,7 +1259,7 @@ Public Class CCommunicator
             '*** Send a write warmstart to SYSALIX Adapter
             Dim warmStartReq As CGDCDataExchangeRequest
 
-            warmStartReq = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.RT_SYSALIX_WRITE, _
+            warmStartReq = New CGDCDataExchangeRequest(CGDCComm.TAcyclicRequestType.BROADCAST, _
                                                         32768, 0, 3, 0, Nothing)
 
 

@@ -80,7 +80,7 @@ Public Class CDiagnosis
             tbxHexPort.Text = AdapterDiagnosis.AdapterInformation.hexPort.ToString
 
             ' Every type other than USB_MOD_ADAPTER is shown as the USB/SYSALIX adapter.
-            If AdapterDiagnosis.AdapterInformation.type = TAdapterInterface.USB_MOD_ADAPTER Then
+            If AdapterDiagnosis.AdapterInformation.type = TAdapterInterface.CyUSB Then
                 tbxType.Text = "USB-Adapter Plus"
             Else
                 tbxType.Text = "USB/SYSALIX Adapter"

@@ -9,7 +9,6 @@ Imports ElvoVik.Global
 <ComClass(CDtmGUIControl.ClassId, CDtmGUIControl.InterfaceId, CDtmGUIControl.EventsId)> _
 <ComVisible(True)> _
 <ProgId(CDtmGUIControl.ProgIdId)> _
-<ClassInterface(ClassInterfaceType.None)> _
 Partial Public Class CDtmGUIControl
     Implements IDtmActiveXControl
     ''' <summary>
@@ -110,12 +109,12 @@ Partial Public Class CDtmGUIControl
             Dim a_TempFilePath As String
             ' If this file is missing, Image.FromFile throws and the labels, the application
             ' control and the translations are all skipped.
-            a_TempFilePath = CType(m_IDtm, CDtmMain).DtmContext.AppPath & "\Resources\krohnelogo.jpg"
+            a_TempFilePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "krohnelogo.jpg")
 
             CompanyLogo.Image = Image.FromFile(a_TempFilePath)
 
             'Set the device image
-            a_TempFilePath = CType(m_IDtm, CDtmMain).DtmContext.AppPath & "\Resources\device.gif"
+            a_TempFilePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "device.gif")
 
             DeviceImage.Image = Image.FromFile(a_TempFilePath)
 

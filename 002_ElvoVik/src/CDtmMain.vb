@@ -5,15 +5,27 @@ Imports System.Runtime.InteropServices
 Imports System.Reflection
 
 ''' <summary>
-''' ComClass takes class, interface and event GUIDs; the class GUID must match the Guid attribute,
-''' and changing any of them makes COM see a new, unregistered class.
+''' ComClass takes class, interface and event GUIDs; the class GUID is the class id, and changing
+''' any of them makes COM see a new, unregistered class.
 ''' </summary>
 <ComClass("FAB5F8F5-26E4-4EF9-A983-05DF343B9D79", "2826FBB4-9A64-43F2-BCD8-8B03A3FF74FB", "14F0F2BF-FC52-4F03-B719-1ED9177A5DC9"), _
  ComVisible(True), _
- Guid("FAB5F8F5-26E4-4EF9-A983-05DF343B9D79"), _
  ProgId("ElvoVik.CDtmMain")> _
 Public Class CDtmMain
     Inherits CFdtInterfaces
+
+    ''' <summary>
+    ''' Evaluation version: configuration is refused after the expiry date.
+    ''' </summary>
+    Private m_TimeRestricted As Boolean = True
+    Private m_ExpiryDate As Date = New Date(2026, 8, 1)
+
+    ''' <summary>
+    ''' The start a frame reaches through the ProgId: the context works on the install folder.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New(New CDtmContext(GetInstallationPath()))
+    End Sub
 
 #Region " FDT implementation "
 
@@ -48,7 +60,7 @@ Public Class CDtmMain
     ''' Configures the DTM; a time restricted DTM refuses the configuration after its expiry date
     ''' </summary>
     ''' <remarks></remarks>
-    Public Overrides Function IDtm_Config(ByVal userInfo As String) As Boolean
+    Public Overrides Function Config(ByVal userInfo As String) As Boolean
         Try
             ' The base configuration runs first; if it fails, False is returned without the expiry
             ' message.
@@ -70,11 +82,11 @@ Public Class CDtmMain
             End If
         Catch ex As Exception
             ' Exceptions are not passed on; the host only sees a refused configuration.
-            IDtm_Config = False
+            Config = False
             Call DtmContext.Tracer.TraceException(MethodBase.GetCurrentMethod(), ex, True)
         Finally
             ' Runs on every path, so the trace records each exit from this method.
-            DtmContext.Tracer.LeaveMethod(MethodBase.GetCurrentMethod, IDtm_Config)
+            DtmContext.Tracer.LeaveMethod(MethodBase.GetCurrentMethod, Config)
         End Try
     End Function
 

@@ -933,7 +933,7 @@ Public Class CFdtInterfaces
       m_DtmContext.Tracer.TraceException(MethodInfo.GetCurrentMethod, ex, True)
       GetChannelParameters = String.Empty
     Finally
-      m_DtmContext.Tracer.LeaveMethod(MethodInfo.GetCurrentMethod(), GetChannels)
+      m_DtmContext.Tracer.LeaveMethod(MethodInfo.GetCurrentMethod(), GetChannelParameters)
     End Try
   End Function
 

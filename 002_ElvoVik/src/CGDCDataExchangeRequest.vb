@@ -32,9 +32,9 @@ Public Class CGDCDataExchangeRequest
         Select Case a_HARTGDCTelegram.CommandNo
             ' Any other command number leaves MessageType at its default.
             Case 128
-                m_MessageType = TAcyclicRequestType.ReadRequestNT
+                m_MessageType = TAcyclicRequestType.STANDARD_REQUEST
             Case 129
-                m_MessageType = TAcyclicRequestType.ReadRequest
+                m_MessageType = TAcyclicRequestType.BROADCAST
         End Select
 
         ' The byteArray is hex text: 4 digits object number, 2 sub number, 2 control, 2 count,

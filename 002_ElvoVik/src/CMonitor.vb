@@ -219,7 +219,7 @@ Public Class CMonitor
         ' a_SysalixRespData is only read on success. On failure it can hold anything.
         If a_Success = True Then
             'on read requests
-            If a_Request.MessageType = TAcyclicRequestType.ReadRequest Then
+            If a_Request.MessageType = TAcyclicRequestType.STANDARD_REQUEST Then
                 dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & Chr(9) & Chr(9) & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
                           "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & Chr(9) & "Ctrl Byte: " & a_SysalixRespData.controlByte.ToString & vbCrLf & _
                           "No. of Bytes: " & a_SysalixRespData.dataCount.ToString & Chr(9) & "Data: " & ByteArrayToHexString(a_SysalixRespData.data, a_SysalixRespData.dataCount)

@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports SYSALIXCommDrv
-Imports CDtmGUIControl.CJaldetoStyleGuideColors
+Imports ElvoVik.CDtmGUIControl.CJaldetoStyleGuideColors
 
 Partial Public Class CParameter
 
@@ -103,9 +103,9 @@ Partial Public Class CParameter
             ' combo index i-1 always matches AdapterInfo(i-1).
             For i As Integer = 1 To m_DtmContext.Communication.AdapterInfo.Length
                 Dim nbr As String = ""
-                If (m_DtmContext.Communication.AdapterInfo(i - 1).type = CGDCComm.TAdapterInterface.SysalixAdapterPlus) Then
+                If (m_DtmContext.Communication.AdapterInfo(i - 1).type = CGDCComm.TAdapterInterface.CyUSB) Then
                     nbr = "USB-Adapter Plus (USB: " & m_DtmContext.Communication.AdapterInfo(i - 1).usbNo.ToString & ", HEX: " & m_DtmContext.Communication.AdapterInfo(i - 1).hexPort.ToString & ")"
-                ElseIf (m_DtmContext.Communication.AdapterInfo(i - 1).type = CGDCComm.TAdapterInterface.SysalixAdapter) Then
+                ElseIf (m_DtmContext.Communication.AdapterInfo(i - 1).type = CGDCComm.TAdapterInterface.EzUSB) Then
                     nbr = "USB/SYSALIX Adapter (USB: " & m_DtmContext.Communication.AdapterInfo(i - 1).usbNo.ToString & ", HEX: " & m_DtmContext.Communication.AdapterInfo(i - 1).hexPort.ToString & ")"
                 End If
                 cbxSelectedAdapter.Items.Add(nbr)

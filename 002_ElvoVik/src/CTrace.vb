@@ -11,6 +11,10 @@ Public Class CTrace
   Private m_TracerRunning As Boolean = False
   Private m_TraceQueue As New Queue
   Private m_DoTrace As Threading.Thread
+  ''' <summary>
+  ''' Every instance writes the same log file, so one writer at a time opens it.
+  ''' </summary>
+  Private Shared ReadOnly m_LogFileLock As New Object
 
 #Region " Public Types "
 
@@ -169,20 +173,22 @@ Public Class CTrace
 
     m_TracerRunning = True
 
-    If System.IO.File.Exists(m_DtmContext.AppPath & "\ElvoVik.log") = True Then
-      m_TraceFile = System.IO.File.AppendText(m_DtmContext.AppPath & "\ElvoVik.log")
-    Else
-      m_TraceFile = System.IO.File.CreateText(m_DtmContext.AppPath & "\ElvoVik.log")
-    End If
+    SyncLock m_LogFileLock
+      If System.IO.File.Exists(m_DtmContext.AppPath & "\ElvoVik.log") = True Then
+        m_TraceFile = System.IO.File.AppendText(m_DtmContext.AppPath & "\ElvoVik.log")
+      Else
+        m_TraceFile = System.IO.File.CreateText(m_DtmContext.AppPath & "\ElvoVik.log")
+      End If
 
-    ' Drains everything queued, including lines added while writing. The file is then closed, so
-    ' it is not held open between bursts.
-    Do While m_TraceQueue.Count > 0
+      ' Drains everything queued, including lines added while writing. The file is then closed, so
+      ' it is not held open between bursts.
+      Do While m_TraceQueue.Count > 0
 
-      m_TraceFile.WriteLine(CStr(m_TraceQueue.Dequeue))
+        m_TraceFile.WriteLine(CStr(m_TraceQueue.Dequeue))
 
-    Loop
-    m_TraceFile.Close()
+      Loop
+      m_TraceFile.Close()
+    End SyncLock
     m_TracerRunning = False
 
   End Sub

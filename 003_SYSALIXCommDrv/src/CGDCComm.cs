@@ -953,7 +953,7 @@ namespace SYSALIXCommDrv
             // returns -1 for an instance no longer in InstancesCollection, and GetByIndex then
             // throws, so events after UninitializeAdapter or a failed InitializeAdapter cannot be
             // delivered.
-            String instanceGUID = Marshal.PtrToStringAuto(pt2Object);
+            String instanceGUID = Marshal.PtrToStringUni(pt2Object);
             Int32 instanceIndex = InstancesCollection.IndexOfKey(instanceGUID);
             CGDCComm mySYSALIXComm = (CGDCComm)InstancesCollection.GetByIndex(instanceIndex);
 
@@ -964,7 +964,7 @@ namespace SYSALIXCommDrv
         {
             // Same lookup as LoggerCallback: the GUID pointer given to BGDC_SendAcyclicRequest
             // routes the reply to the instance that sent it.
-            String instanceGUID = Marshal.PtrToStringAuto(pt2Object);
+            String instanceGUID = Marshal.PtrToStringUni(pt2Object);
             Int32 instanceIndex = InstancesCollection.IndexOfKey(instanceGUID);
             CGDCComm mySYSALIXComm = (CGDCComm)InstancesCollection.GetByIndex(instanceIndex);
 
