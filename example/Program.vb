@@ -10,8 +10,6 @@ Public Module Program
     Public Sub Main(ByVal args As String())
         Dim functionName As String = If(args.Length > 0, args(0), "Parameters")
         Dim frame As New ExampleFrame
-        ' The registered DTM is found beside the frame, as COM finds the server of a ProgId.
-        Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ElvoVik.dll"))
 
         Dim dtm As Object = CreateObject("ElvoVik.CDtmMain")
         CType(dtm, Jigfdt.COMInterop.UCOMIPersistStreamInit).InitNew()

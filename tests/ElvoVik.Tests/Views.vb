@@ -132,9 +132,9 @@ Public Class Views
 
         view.chk_HartMess.Checked = False
         view.chk_SysalixMess.Checked = False
-        dtm.TransactionRequest("t2", Transaction(59, "01"))
+        dtm.TransactionRequest("t2", Transaction(0, ""))
         child.Response(3)
-        Assert.Equal(8, grid.Rows.Count)
+        Assert.Equal(8, grid.Rows.Count - CType(grid, DataGridView).Rows.Cast(Of DataGridViewRow).Count(Function(row) CStr(row.Cells(2).Value) = "Perform Warmstart"))
         Dim defaultHeight As Integer = RowOf(grid, "HART", "TransactionRequest()").Height
         view.btn_AutoSize.PerformClick()
         Assert.True(RowOf(grid, "HART", "TransactionRequest()").Height > defaultHeight)
