@@ -79,7 +79,7 @@ Public Class CDiagnosis
             tbxUsbNo.Text = AdapterDiagnosis.AdapterInformation.usbNo.ToString
             tbxHexPort.Text = AdapterDiagnosis.AdapterInformation.hexPort.ToString
 
-            ' Every type other than USB_MOD_ADAPTER is shown as the USB/SYSALIX adapter.
+            ' Every type other than CyUSB (the USB-Adapter Plus) is shown as the USB/SYSALIX adapter.
             If AdapterDiagnosis.AdapterInformation.type = TAdapterInterface.CyUSB Then
                 tbxType.Text = "USB-Adapter Plus"
             Else
