@@ -6,7 +6,8 @@ cd "$(dirname "$0")"
 dotnet build tests/ElvoVik.Tests/ElvoVik.Tests.vbproj -nologo -v q || exit 1
 dotnet build tests/CSharp.Tests/CSharp.Tests.csproj -nologo -v q || exit 1
 
-runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+packages=$(dotnet nuget locals global-packages --list | sed "s/^global-packages: //")
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 results=TestResults.xml
 rm -f "$results"
 MONO_IOMAP=all timeout 900 xvfb-run -a mono "$runner" \
