@@ -3,9 +3,7 @@ Imports Microsoft.Win32
 
 ''' <summary>One test per job of the DTM, each from its start.</summary>
 Public Class Jobs
-
-    Private ReadOnly m_Frame As New TestFrame
-    Private m_Context As CDtmContext
+    Inherits DtmTest
 
     Private Shared Function NewDtmMain(ByVal a_Frame As TestFrame) As Object
         Dim dtm As Object = CreateObject("ElvoVik.CDtmMain")

@@ -2,9 +2,7 @@ Imports System.Xml
 
 ''' <summary>The rules, branches and error paths that the jobs rest on.</summary>
 Public Class Rules
-
-    Private ReadOnly m_Frame As New TestFrame
-    Private m_Context As CDtmContext
+    Inherits DtmTest
 
     <Fact>
     Public Sub CallsOutsideTheirStatesAreRefused()

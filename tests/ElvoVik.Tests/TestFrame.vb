@@ -98,6 +98,24 @@ Public Class TestStream
     End Sub
 End Class
 
+''' <summary>
+''' A test on a DTM of its own. Afterwards its adapter is released, so that a warm start timer it
+''' left running can no longer reach the adapter of a later test; its monitor, closed with the
+''' test's window, is detached first.
+''' </summary>
+Public MustInherit Class DtmTest
+    Implements IDisposable
+
+    Protected ReadOnly m_Frame As New TestFrame
+    Protected m_Context As CDtmContext
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Context Is Nothing Then Return
+        m_Context.MonitorCtrl = Nothing
+        m_Context.Communication.ReleaseCommunication()
+    End Sub
+End Class
+
 Public Module Fixture
     Public ReadOnly InstallFolder As String = Path.GetDirectoryName(GetType(CDtmContext).Assembly.Location)
     Public Const Tag As String = "Adapter1"

@@ -2,9 +2,7 @@ Imports C1.Win.C1FlexGrid
 
 ''' <summary>The GUI control and its views (jobs 23-26), shown in a window as a frame shows them.</summary>
 Public Class Views
-
-    Private ReadOnly m_Frame As New TestFrame
-    Private m_Context As CDtmContext
+    Inherits DtmTest
 
     Private Shared Function Shown(ByVal a_Control As Control) As Form
         Dim window As New Form With {.Width = 640, .Height = 560}
