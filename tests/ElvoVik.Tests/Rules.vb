@@ -71,26 +71,22 @@ Public Class Rules
     <Fact>
     Public Sub ReadOfAnUnknownObjectAndADelayedResponse()
         Environment.SetEnvironmentVariable("SYSALIX_DELAYED_OBJECTS", "100,4661")
-        Try
-            Dim child As New TestChild
-            Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
-            m_Context.Communication.DRDelay = 500
-            Connect(dtm, child)
-            child.Response(1)
-            dtm.TransactionRequest("unknown", Transaction(128, "123501C000"))
-            Assert.Equal("", ByteArray(child.Response(2), "unknown", 1))
-            dtm.TransactionRequest("write", Transaction(129, "123501C003A1B2C3"))
-            dtm.TransactionRequest("delayed", Transaction(128, "123501C000"))
-            dtm.TransactionRequest("early", Transaction(131, ""))
-            child.Response(3)
-            Assert.Equal("1235010100", ByteArray(child.Response(4), "delayed", 13))
-            Assert.Equal("A00000000000", ByteArray(child.Response(5), "early", 0))
-            Assert.True(WaitFor(Function() Not m_Context.Communication.GetAdapterDiagnosis().CommunicationStatus.WaitDelayedResponse))
-            dtm.TransactionRequest("data", Transaction(131, ""))
-            Assert.Equal("40123501" & "0A" & "05" & "C0" & "00" & "A1B2C3", ByteArray(child.Response(6), "data", 0))
-        Finally
-            Environment.SetEnvironmentVariable("SYSALIX_DELAYED_OBJECTS", Nothing)
-        End Try
+        Dim child As New TestChild
+        Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
+        m_Context.Communication.DRDelay = 500
+        Connect(dtm, child)
+        child.Response(1)
+        dtm.TransactionRequest("unknown", Transaction(128, "123501C000"))
+        Assert.Equal("", ByteArray(child.Response(2), "unknown", 1))
+        dtm.TransactionRequest("write", Transaction(129, "123501C003A1B2C3"))
+        dtm.TransactionRequest("delayed", Transaction(128, "123501C000"))
+        dtm.TransactionRequest("early", Transaction(131, ""))
+        child.Response(3)
+        Assert.Equal("1235010100", ByteArray(child.Response(4), "delayed", 13))
+        Assert.Equal("A00000000000", ByteArray(child.Response(5), "early", 0))
+        Assert.True(WaitFor(Function() Not m_Context.Communication.GetAdapterDiagnosis().CommunicationStatus.WaitDelayedResponse))
+        dtm.TransactionRequest("data", Transaction(131, ""))
+        Assert.Equal("40123501" & "0A" & "05" & "C0" & "00" & "A1B2C3", ByteArray(child.Response(6), "data", 0))
     End Sub
 
     <Fact>
@@ -106,14 +102,10 @@ Public Class Rules
     <Fact>
     Public Sub SetCommunicationWithoutAdapterTellsTheUser()
         Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "0")
-        Try
-            Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
-            Assert.False(dtm.SetCommunication(Nothing))
-            Assert.Contains("fdt:string=""Unable to set communication. No SYSALIX Adapter connected!""", Assert.Single(m_Frame.Dialogs))
-            Assert.Equal(TDtmState.dsConfigured, m_Context.DtmState)
-        Finally
-            Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", Nothing)
-        End Try
+        Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
+        Assert.False(dtm.SetCommunication(Nothing))
+        Assert.Contains("fdt:string=""Unable to set communication. No SYSALIX Adapter connected!""", Assert.Single(m_Frame.Dialogs))
+        Assert.Equal(TDtmState.dsConfigured, m_Context.DtmState)
     End Sub
 
     <Fact>

@@ -99,9 +99,10 @@ Public Class TestStream
 End Class
 
 ''' <summary>
-''' A test on a DTM of its own. Afterwards its adapter is released, so that a warm start timer it
-''' left running can no longer reach the adapter of a later test; its monitor, closed with the
-''' test's window, is detached first.
+''' A test on a DTM of its own. Afterwards the driver stand-in's settings return to their defaults
+''' and the adapter is released, so that a warm start timer the test left running can no longer
+''' reach the adapter of a later test; its monitor, closed with the test's window, is detached
+''' first.
 ''' </summary>
 Public MustInherit Class DtmTest
     Implements IDisposable
@@ -110,6 +111,8 @@ Public MustInherit Class DtmTest
     Protected m_Context As CDtmContext
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", Nothing)
+        Environment.SetEnvironmentVariable("SYSALIX_DELAYED_OBJECTS", Nothing)
         If m_Context Is Nothing Then Return
         m_Context.MonitorCtrl = Nothing
         m_Context.Communication.ReleaseCommunication()

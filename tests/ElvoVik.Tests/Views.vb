@@ -47,40 +47,36 @@ Public Class Views
     <Fact>
     Public Sub Job24_ParameterView()
         Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "2")
-        Try
-            Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
-            Dim view As New CParameter(m_Context)
-            Dim window As Form = Shown(view)
-            Assert.Equal({"USB/SYSALIX Adapter (USB: 0, HEX: 16)", "USB-Adapter Plus (USB: 1, HEX: 17)"}, view.cbxSelectedAdapter.Items.Cast(Of String))
-            Assert.Equal("Communication retries", view.lblCommunicationRetries.Text)
-            view.cbxSelectedAdapter.SelectedIndex = 1
-            view.cbxCommunicationRetries.SelectedIndex = 2
-            view.cbxWarmstartTimeout.SelectedIndex = 1
-            view.cbxDrDelay.SelectedIndex = 3
-            Assert.Equal(1, m_Context.Communication.AdapterIndex)
-            Assert.Equal(2, m_Context.Communication.CommunicationRetries)
-            Assert.Equal(2000, m_Context.Communication.WarmstartDelay)
-            Assert.Equal(2000, m_Context.Communication.DRDelay)
-            view.OnApply()
-            view.cbxCommunicationRetries.SelectedIndex = 0
-            view.cbxDrDelay.SelectedIndex = 0
-            view.OnCancel()
-            Assert.Equal(2, m_Context.Communication.CommunicationRetries)
-            Assert.Equal(2000, m_Context.Communication.DRDelay)
+        Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
+        Dim view As New CParameter(m_Context)
+        Dim window As Form = Shown(view)
+        Assert.Equal({"USB/SYSALIX Adapter (USB: 0, HEX: 16)", "USB-Adapter Plus (USB: 1, HEX: 17)"}, view.cbxSelectedAdapter.Items.Cast(Of String))
+        Assert.Equal("Communication retries", view.lblCommunicationRetries.Text)
+        view.cbxSelectedAdapter.SelectedIndex = 1
+        view.cbxCommunicationRetries.SelectedIndex = 2
+        view.cbxWarmstartTimeout.SelectedIndex = 1
+        view.cbxDrDelay.SelectedIndex = 3
+        Assert.Equal(1, m_Context.Communication.AdapterIndex)
+        Assert.Equal(2, m_Context.Communication.CommunicationRetries)
+        Assert.Equal(2000, m_Context.Communication.WarmstartDelay)
+        Assert.Equal(2000, m_Context.Communication.DRDelay)
+        view.OnApply()
+        view.cbxCommunicationRetries.SelectedIndex = 0
+        view.cbxDrDelay.SelectedIndex = 0
+        view.OnCancel()
+        Assert.Equal(2, m_Context.Communication.CommunicationRetries)
+        Assert.Equal(2000, m_Context.Communication.DRDelay)
 
-            Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "1")
-            view.btnUpdate.PerformClick()
-            Assert.Equal({"USB/SYSALIX Adapter (USB: 0, HEX: 16)"}, view.cbxSelectedAdapter.Items.Cast(Of String))
-            Assert.Equal(0, m_Context.Communication.AdapterIndex)
+        Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "1")
+        view.btnUpdate.PerformClick()
+        Assert.Equal({"USB/SYSALIX Adapter (USB: 0, HEX: 16)"}, view.cbxSelectedAdapter.Items.Cast(Of String))
+        Assert.Equal(0, m_Context.Communication.AdapterIndex)
 
-            Assert.True(dtm.SetCommunication(Nothing))
-            Assert.False(view.cbxSelectedAdapter.Enabled)
-            Assert.False(view.cbxDrDelay.Enabled)
-            Assert.False(view.btnUpdate.Enabled)
-            window.Close()
-        Finally
-            Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", Nothing)
-        End Try
+        Assert.True(dtm.SetCommunication(Nothing))
+        Assert.False(view.cbxSelectedAdapter.Enabled)
+        Assert.False(view.cbxDrDelay.Enabled)
+        Assert.False(view.btnUpdate.Enabled)
+        window.Close()
     End Sub
 
     <Fact>
