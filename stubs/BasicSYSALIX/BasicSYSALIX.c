@@ -52,7 +52,6 @@ static int selected = -1;           /* scanned adapter in slot 0 */
 static int loggedIn;
 static unsigned short commStatus;
 static TObject objects[MAX_OBJECTS];
-static int retries;
 static unsigned long generation; /* bumped by load and unload, so a delayed answer of an old load is dropped */
 
 /* HART command 0 identity record of the played device: 254, manufacturer, device type, preambles,
@@ -206,7 +205,6 @@ int BGDC_AdapterFirmwareVersion(int index, char *version)
 
 int BGDC_SetAcyclicParameter(int maxAcyclicRetries)
 {
-    retries = maxAcyclicRetries;
     return OK;
 }
 
