@@ -166,6 +166,20 @@ Namespace C1.Win.C1FlexGrid
             Return New Row(MyBase.Rows(index))
         End Function
 
+        ''' <summary>
+        ''' Draws a cell's text from its top without a line limit, as this grid does: WinForms under Mono
+        ''' draws no text at all in a row lower than one text line, such as the designer's default row.
+        ''' </summary>
+        Protected Overrides Sub OnCellPainting(ByVal e As DataGridViewCellPaintingEventArgs)
+            MyBase.OnCellPainting(e)
+            If e.Handled OrElse e.RowIndex < 0 OrElse (e.PaintParts And DataGridViewPaintParts.ContentForeground) = 0 Then Return
+            e.Paint(e.ClipBounds, e.PaintParts And Not DataGridViewPaintParts.ContentForeground)
+            Dim selected As Boolean = (e.State And DataGridViewElementStates.Selected) <> 0
+            TextRenderer.DrawText(e.Graphics, CStr(e.FormattedValue), e.CellStyle.Font, e.CellBounds,
+                                  If(selected, e.CellStyle.SelectionForeColor, e.CellStyle.ForeColor), TextFormatFlags.EndEllipsis Or TextFormatFlags.NoPrefix)
+            e.Handled = True
+        End Sub
+
         Public Sub AutoSizeRows()
             AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells)
         End Sub
