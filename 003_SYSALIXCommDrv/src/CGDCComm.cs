@@ -73,9 +73,10 @@ namespace SYSALIXCommDrv
 
         /// <summary>
         /// The delegates are held in static fields so the garbage collector does not collect them
-        /// while native code still holds their function pointers. Each new instance replaces them,
-        /// but both wrap static methods, so the instance that owns a callback is found through the
-        /// GUID, not through the delegate.
+        /// while native code still holds their function pointers. The first instance creates them and
+        /// later ones reuse them, so a pointer the driver already holds stays valid; both wrap static
+        /// methods, so the instance that owns a callback is found through the GUID, not through the
+        /// delegate.
         /// </summary>
         static pt2SysalixEventCallbackFunction m_LoggerCallback = null;
         static pt2AcyclicCallbackFunction m_AcyclicRequestCallback = null;
@@ -484,8 +485,8 @@ namespace SYSALIXCommDrv
                         throw new System.Exception("Version of BasicSYSALIX.dll is not supported!");
                     }
 
-                    m_LoggerCallback = new pt2SysalixEventCallbackFunction(LoggerCallback);
-                    m_AcyclicRequestCallback = new pt2AcyclicCallbackFunction(AcyclicCallback);
+                    m_LoggerCallback = m_LoggerCallback ?? new pt2SysalixEventCallbackFunction(LoggerCallback);
+                    m_AcyclicRequestCallback = m_AcyclicRequestCallback ?? new pt2AcyclicCallbackFunction(AcyclicCallback);
                     m_InstanceGUID = System.Guid.NewGuid().ToString();
                     if (InstancesCollection == null)
                     {
@@ -582,12 +583,11 @@ namespace SYSALIXCommDrv
             // The last argument false keeps the adapter lock in force, so an adapter held by
             // another process is refused.
             Int32 retVal = BGDC_SelectAdapter( 0, AdapterInfo.type, portAddress, false);
-            // On this early return, and on the timeout below, the GUID handle stays allocated, the
-            // driver stays loaded and the logger handler stays attached; only the registry entry
-            // is removed.
+            // On this early return, and on the timeout below, UninitializeAdapter unloads the driver,
+            // frees the GUID handle and detaches the logger handler, so a retry starts afresh.
             if( retVal != (Int32)SysalixEventCode.SYSALIX_OK )
             {
-                InstancesCollection.Remove( m_InstanceGUID );
+                UninitializeAdapter();
                 return retVal;
             }
 
@@ -598,7 +598,7 @@ namespace SYSALIXCommDrv
             {
                 if (DateTime.Now > Timer.Add(new TimeSpan(0, 0, 0, 0, LOAD_FW_TIMEOUT)))
                 {
-                    InstancesCollection.Remove(m_InstanceGUID);
+                    UninitializeAdapter();
                     return ADAPTER_LOAD_FW_TIMED_OUT;
                 }
             }
@@ -610,7 +610,7 @@ namespace SYSALIXCommDrv
         /// <summary>
         /// Unloads the driver before freeing the GUID handle so no callback can read the pinned
         /// string after it is released. Free throws if InitializeAdapter never allocated the
-        /// handle.
+        /// handle, or failed and freed it already.
         /// </summary>
         public void UninitializeAdapter()
         {
@@ -654,7 +654,8 @@ namespace SYSALIXCommDrv
                 }
                 retVal = BGDC_IsAdapterLoggedIn(0);
             }
-            return (Int32)SysalixEventCode.SYSALIX_OK;
+            // An error code from the poll also ends the loop and is passed back to the caller.
+            return retVal > ADAPTER_LOGGED_IN ? retVal : (Int32)SysalixEventCode.SYSALIX_OK;
         }
 
         public Int32 DisconnectAdapter()
@@ -684,8 +685,8 @@ namespace SYSALIXCommDrv
 
             Timer = DateTime.Now;
             retVal = BGDC_IsAdapterLoggedIn(0);
-            // An error code from IsAdapterLoggedIn also ends this loop, so the method can report
-            // OK without a confirmed logout.
+            // An error code from IsAdapterLoggedIn also ends this loop and is passed back to the
+            // caller.
             while (retVal == ADAPTER_LOGGED_IN)
             {
                 if (DateTime.Now > Timer.Add(new TimeSpan(0, 0, 0, 0, LOG_IN_TIMEOUT)))
@@ -694,7 +695,7 @@ namespace SYSALIXCommDrv
                 }
                 retVal = BGDC_IsAdapterLoggedIn(0);
             }
-            return (Int32)SysalixEventCode.SYSALIX_OK;
+            return retVal > ADAPTER_LOGGED_IN ? retVal : (Int32)SysalixEventCode.SYSALIX_OK;
         }
 
         public Int32 AcyclicRequest(TAcyclicRequestType type, Int32 objectNo, Int32 subNo, Int32 controlByte, Int32 noOfBytes, Byte[] communicationData)
@@ -950,11 +951,11 @@ namespace SYSALIXCommDrv
         static void LoggerCallback(System.IntPtr pt2Object, ref SysalixEvent log)
         {
             // The pointer is the pinned GUID passed at driver load or with the request. IndexOfKey
-            // returns -1 for an instance no longer in InstancesCollection, and GetByIndex then
-            // throws, so events after UninitializeAdapter or a failed InitializeAdapter cannot be
-            // delivered.
+            // returns -1 for an instance no longer in InstancesCollection; events after
+            // UninitializeAdapter or a failed InitializeAdapter are dropped.
             String instanceGUID = Marshal.PtrToStringUni(pt2Object);
             Int32 instanceIndex = InstancesCollection.IndexOfKey(instanceGUID);
+            if (instanceIndex < 0) return;
             CGDCComm mySYSALIXComm = (CGDCComm)InstancesCollection.GetByIndex(instanceIndex);
 
             mySYSALIXComm.OnNewLoggerValue(new LoggerEventArgs(log));
