@@ -359,22 +359,25 @@ Public Class CCommunicator
             request = New CHARTDataExchangeRequest(m_DtmContext, invokeId, fieldbusFrame)
 
             '*** Remember it our request queue
-            m_TransactionReqQueue.Enqueue(request)
+            SyncLock m_TransactionReqQueue
+                m_TransactionReqQueue.Enqueue(request)
 
-            ' The request is queued before the running flag is checked, so a server loop still
-            ' running picks it up. A new thread is started only while the flag is False; the flag
-            ' is set here, before the start, so a request right behind this one starts no second
-            ' server, and AcyclicTransactionServer clears it.
-            If Not m_AcyclicCommThreadRunning Then
-                m_AcyclicCommThreadRunning = True
+                ' The request is queued before the running flag is checked, so a server loop still
+                ' running picks it up. A new thread is started only while the flag is False; the flag
+                ' is set here, before the start, so a request right behind this one starts no second
+                ' server. AcyclicTransactionServer clears it under the same lock as it finds the
+                ' queue empty, so no request is left behind in between.
+                If Not m_AcyclicCommThreadRunning Then
+                    m_AcyclicCommThreadRunning = True
 
-                '*** ... and if not, start an acyclic communication thread
-                m_AcyclicCommThread = New Thread(AddressOf Me.AcyclicTransactionServer)
-                m_AcyclicCommThread.Name = "Acyclic communication thread"
+                    '*** ... and if not, start an acyclic communication thread
+                    m_AcyclicCommThread = New Thread(AddressOf Me.AcyclicTransactionServer)
+                    m_AcyclicCommThread.Name = "Acyclic communication thread"
 
-                '*** Start the thread
-                m_AcyclicCommThread.Start()
-            End If
+                    '*** Start the thread
+                    m_AcyclicCommThread.Start()
+                End If
+            End SyncLock
 
             Return True
 
@@ -578,6 +581,9 @@ Public Class CCommunicator
                 Dim commErr As CCommunicationError = New CCommunicationError(m_DtmContext)
                 strDiscRespTelegram = commErr.GetCommError(m_FdtTag, TFdtCommunicationError.dtmSpecific, errMsg)
 
+                '*** Send the error response
+                m_DeviceCallbackInterface.OnDisconnectResponse(m_DisconnectReqInvokeId, strDiscRespTelegram)
+
                 '*** Trace the error
                 m_DtmContext.Tracer.TraceError(MethodBase.GetCurrentMethod, errMsg, True)
                 blnResult = False
@@ -586,6 +592,12 @@ Public Class CCommunicator
             End If
 
         Catch ex As Exception
+            'SYSALIXComm returned an exception
+            Dim commErr As CCommunicationError = New CCommunicationError(m_DtmContext)
+
+            '*** Send the error response, unless the callback interface is already released
+            If Not m_DeviceCallbackInterface Is Nothing Then _
+                m_DeviceCallbackInterface.OnDisconnectResponse(m_DisconnectReqInvokeId, commErr.GetCommError(m_FdtTag, TFdtCommunicationError.dtmSpecific, "Unknown error"))
 
             '*** Trace the exception
             m_DtmContext.Tracer.TraceException(MethodBase.GetCurrentMethod, ex, True)
@@ -624,11 +636,14 @@ Public Class CCommunicator
         m_WarmstartTmr.Stop()
 
         ' Requests are answered one at a time in queue order, and each dequeued request gets
-        ' one OnTransactionResponse call, with data or an error telegram.
+        ' one OnTransactionResponse call, with data or an error telegram. The queue's lock is
+        ' held while the queue is looked at, and from its last look until the flag is cleared.
+        Monitor.Enter(m_TransactionReqQueue)
         Do While m_TransactionReqQueue.Count > 0
 
             '*** Get the first request in the queue
             m_ActualRequest = CType(m_TransactionReqQueue.Dequeue, CHARTDataExchangeRequest)
+            Monitor.Exit(m_TransactionReqQueue)
             ' Command 0 is read through ReadCmd0, 59 is echoed, 128 is a SYSALIX read with retry,
             ' 129 a SYSALIX write and 131 a delayed-response poll. Any other number gets an empty
             ' reply.
@@ -712,7 +727,7 @@ Public Class CCommunicator
                                 '*** Convert the response to a HART response telegram
                                 strResponse = m_ActualRequest.GetHARTResponse(strData, byCodeStatus, byDataStatus)
 
-                            ElseIf intResult = 100212 And m_ResponseValue.Response.controlByte = 136 Then
+                            ElseIf intResult = 100212 AndAlso m_ResponseValue.Response.controlByte = 136 Then
 
                                 '*** Invalid object data
                                 byDataStatus = 0
@@ -738,7 +753,7 @@ Public Class CCommunicator
                                 '*** Convert the response to a HART response telegram
                                 strResponse = m_ActualRequest.GetHARTResponse(strData, byCodeStatus, byDataStatus)
 
-                            ElseIf intResult = 200212 And m_ResponseValue.Response.controlByte = 130 Then
+                            ElseIf intResult = 200212 AndAlso m_ResponseValue.Response.controlByte = 130 Then
 
                                 ' 200212 with control byte 130 gives empty data with data
                                 ' status 6.
@@ -862,6 +877,7 @@ Public Class CCommunicator
 
             '****** Send answer to device ..... here the write response value must be sent to the device manager
             m_DeviceCallbackInterface.OnTransactionResponse(m_ActualRequest.InvokeId, strResponse)
+            Monitor.Enter(m_TransactionReqQueue)
         Loop
 
         ' While the adapter reports WaitDelayedResponse, the timer stays stopped and no warm
@@ -871,6 +887,7 @@ Public Class CCommunicator
 
         '*** The thead has ended. No more acyclic requests in the queue
         m_AcyclicCommThreadRunning = False
+        Monitor.Exit(m_TransactionReqQueue)
     End Sub
 
 #Region "Functions to perform a read/write request"
@@ -1226,8 +1243,9 @@ Public Class CCommunicator
                 Do While m_SysalixComm.AcyclicOperationPending
                 Loop
 
+                ' A write has no reply; the monitor shows a broadcast without response data.
                 If Not m_DtmContext.MonitorCtrl Is Nothing Then m_DtmContext.MonitorCtrl.MonitorSysalixResp(a_SysalixReq, True, _
-                                                         m_ResponseValue.Response, "")
+                                                         Nothing, "")
                 strObject = Hex(a_SysalixReq.ObjectNo).PadLeft(4, Chr(48))
                 strSubNo = Hex(a_SysalixReq.SubNo).PadLeft(2, Chr(48))
                 strControl = Hex(a_SysalixReq.ControlByte).PadLeft(2, Chr(48))
@@ -1302,11 +1320,10 @@ Public Class CCommunicator
     ''' <param name="a_SubNo">The subindex of the request</param>
     ''' <returns>Response telegram with invalid object data</returns>
     Private Function GetInvalidObjData(ByVal a_ObjNo As Integer, ByVal a_SubNo As Integer) As String
-        ' The hex digits of the object and subindex are followed by "8800" and padded with
-        ' zeros at the front to 10 characters. Object 14000 with subindex 33 gives
-        ' "36B0218800". Subindex 5 gives "36B058800", padded to "036B058800", because padding
-        ' goes only to the front. Longer results are not shortened.
-        GetInvalidObjData = Hex(a_ObjNo) & Hex(a_SubNo) & "8800"
+        ' The object (4 hex digits) and subindex (2) are followed by "8800", 10 characters in
+        ' all. Object 14000 with subindex 33 gives "36B0218800", subindex 5 "36B0058800".
+        ' Longer results are not shortened.
+        GetInvalidObjData = Hex(a_ObjNo).PadLeft(4, "0"c) & Hex(a_SubNo).PadLeft(2, "0"c) & "8800"
         While GetInvalidObjData.Length < 10
             GetInvalidObjData = "0" + GetInvalidObjData
         End While

@@ -55,10 +55,13 @@ Partial Public Class CDtmGUIControl
         m_IDtm = dtm
 
         'Initialize controls of this usercontrol
-        InitializeCtrl(GetFunctionId(functionCall))
-
-        ' If init is successful return true
-        Return True
+        ' If init is successful return true; a function call that cannot be read returns False.
+        Try
+            Return InitializeCtrl(GetFunctionId(functionCall))
+        Catch ex As Exception
+            CType(m_IDtm, CDtmMain).DtmContext.Tracer.TraceException(System.Reflection.MethodBase.GetCurrentMethod, ex, True)
+            Return False
+        End Try
 
     End Function
 
@@ -78,8 +81,8 @@ Partial Public Class CDtmGUIControl
             CType(m_IDtm, CDtmMain).DtmContext.MonitorCtrl = Nothing
         End If
 
-        ' The view is disposed before the frame is told the application closed.
-        Me.m_AppCtrl.Dispose()
+        ' The view, if one was opened, is disposed before the frame is told the application closed.
+        If Me.m_AppCtrl IsNot Nothing Then Me.m_AppCtrl.Dispose()
 
         CType(m_IDtm, CDtmMain).DtmContext.FdtContainer.OnApplicationClosed(Me.m_InvokeId)
         ' m_IDtm is cleared last because every earlier step casts it.
@@ -91,9 +94,8 @@ Partial Public Class CDtmGUIControl
 #Region "Initialize Control"
 
     'Initialize all controls of this usercontrol
-    Private Sub InitializeCtrl(ByVal a_FunctionId As Integer)
-        ' Any exception from here on is traced and swallowed, so Init still returns True and the
-        ' screen may be left partly filled.
+    Private Function InitializeCtrl(ByVal a_FunctionId As Integer) As Boolean
+        ' Any exception from here on is traced and makes Init return False.
         Try
 
             ' This handler must be paired with the RemoveHandler in PrepareToRelease, or the
@@ -108,7 +110,7 @@ Partial Public Class CDtmGUIControl
             'Set the company logo
             Dim a_TempFilePath As String
             ' If this file is missing, Image.FromFile throws and the labels, the application
-            ' control and the translations are all skipped.
+            ' control and the translations are all skipped, and Init returns False.
             a_TempFilePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "krohnelogo.jpg")
 
             CompanyLogo.Image = Image.FromFile(a_TempFilePath)
@@ -153,11 +155,13 @@ Partial Public Class CDtmGUIControl
 
             'Set the language of all UI elements
             SetLanguage()
+            Return True
 
         Catch ex As Exception
             CType(m_IDtm, CDtmMain).DtmContext.Tracer.TraceException(System.Reflection.MethodBase.GetCurrentMethod, ex, True)
+            Return False
         End Try
-    End Sub
+    End Function
 
     'Obtain the fdtFunctionId from the XML structure of the function call
     Private Function GetFunctionId(ByVal a_FunctionCall As String) As Integer
@@ -177,8 +181,8 @@ Partial Public Class CDtmGUIControl
         'Get FdtFunctionId
         m_FdtFunctionCall = m_XmlNods(0).Attributes.GetNamedItem("func:functionId").Value
         ' GetFunctionId runs outside the Try in InitializeCtrl, so malformed XML, a missing
-        ' FDTFunctionCall element or functionId attribute, or a non-numeric id throws out of Init
-        ' instead of returning False.
+        ' FDTFunctionCall element or functionId attribute, or a non-numeric id throws to Init,
+        ' which returns False.
         m_FunctionId = Integer.Parse(m_FdtFunctionCall)
         Return m_FunctionId
 

@@ -333,8 +333,9 @@ Public Class CFdtRegisterServices
             FdtDtmKey.CreateSubKey("Implemented Categories\{036D1494-387B-11D4-86E1-00E0987270B9}").Close()
             FdtDtmKey.CreateSubKey("Implemented Categories\{036D1495-387B-11D4-86E1-00E0987270B9}").Close()
 
-
-            FdtDtmKey.CreateSubKey("Implemented Categories\{036D1498-387B-11D4-86E1-00E0987270B9}").Close()
+            ' The DTM categories above are those of this communication DTM; the protocol categories
+            ' are the requested ones.
+            CreateCategoryForFdtDtm(FdtDtmKey, aDtmProtId And Not RTCommProtocolId.FdtDtmCategories)
             SubKey = FdtDtmKey.CreateSubKey("TypeLib")
 
             Dim iid As Guid = Marshal.GetTypeLibGuidForAssembly(t.Assembly)

@@ -3,7 +3,9 @@ Partial Class CMonitor
 
     'UserControl overrides dispose to clean up the component list.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        RemoveHandler m_DtmContext.DtmEvent, AddressOf DtmEvent
+        If m_DtmContext IsNot Nothing Then
+            RemoveHandler m_DtmContext.DtmEvent, AddressOf DtmEvent
+        End If
 
         If disposing Then
             If Not (components Is Nothing) Then

@@ -65,8 +65,8 @@ Partial Public Class CParameter
         cbxCommunicationRetries.SelectedIndex = m_DtmContext.Communication.CommunicationRetries
 
         ' Setting SelectedIndex fires the change handlers, which write the same value back to
-        ' Communication.
-        cbxSelectedAdapter.SelectedIndex = m_DtmContext.Communication.AdapterIndex
+        ' Communication. Without adapters the placeholder chosen above stays selected.
+        If m_DtmContext.Communication.AdapterInfo IsNot Nothing Then cbxSelectedAdapter.SelectedIndex = m_DtmContext.Communication.AdapterIndex
         ' Delay must be 1000 to 5000 ms in 1000 steps: 3000 / 1000 - 1 = index 2 ("3000"). The
         ' Double result is rounded to Integer, and anything outside 0..4 is rejected by the
         ' ComboBox.

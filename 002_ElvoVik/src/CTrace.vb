@@ -146,23 +146,28 @@ Public Class CTrace
 #Region " Private Methods "
 
   ''' <summary>
-  ''' Enqueues the message and starts a writer thread unless one is marked as running.
+  ''' Enqueues the message and starts a writer thread unless one is marked as running. The queue's
+  ''' lock covers the flag too: the writer clears it under that lock once the queue is empty, so
+  ''' a writer that is still closing the file takes no more lines and a new one is started.
   ''' </summary>
   Private Sub Trace(ByVal a_Msg As String)
 
-    m_TraceQueue.Enqueue(a_Msg)
+    SyncLock m_TraceQueue
+      m_TraceQueue.Enqueue(a_Msg)
 
-    If m_TracerRunning = False Then
-      If m_DoTrace Is Nothing Then
-        m_DoTrace = New Threading.Thread(New Threading.ThreadStart(AddressOf DoTracing))
-        m_DoTrace.Name = "TraceThread"
-        m_DoTrace.Start()
-      ElseIf m_DoTrace.IsAlive = False Then
-        m_DoTrace = New Threading.Thread(New Threading.ThreadStart(AddressOf DoTracing))
-        m_DoTrace.Name = "TraceThread"
-        m_DoTrace.Start()
+      If m_TracerRunning = False Then
+        m_TracerRunning = True
+        If m_DoTrace Is Nothing Then
+          m_DoTrace = New Threading.Thread(New Threading.ThreadStart(AddressOf DoTracing))
+          m_DoTrace.Name = "TraceThread"
+          m_DoTrace.Start()
+        Else
+          m_DoTrace = New Threading.Thread(New Threading.ThreadStart(AddressOf DoTracing))
+          m_DoTrace.Name = "TraceThread"
+          m_DoTrace.Start()
+        End If
       End If
-    End If
+    End SyncLock
 
   End Sub
 
@@ -180,16 +185,19 @@ Public Class CTrace
         m_TraceFile = System.IO.File.CreateText(m_DtmContext.AppPath & "\ElvoVik.log")
       End If
 
-      ' Drains everything queued, including lines added while writing. The file is then closed, so
-      ' it is not held open between bursts.
-      Do While m_TraceQueue.Count > 0
+      ' Drains everything queued, then clears the running flag under the queue's lock, so a line
+      ' queued afterwards starts a new writer. The file is then closed, so it is not held open
+      ' between bursts.
+      SyncLock m_TraceQueue
+        Do While m_TraceQueue.Count > 0
 
-        m_TraceFile.WriteLine(CStr(m_TraceQueue.Dequeue))
+          m_TraceFile.WriteLine(CStr(m_TraceQueue.Dequeue))
 
-      Loop
+        Loop
+        m_TracerRunning = False
+      End SyncLock
       m_TraceFile.Close()
     End SyncLock
-    m_TracerRunning = False
 
   End Sub
 

@@ -179,17 +179,19 @@ Public Class Jobs
         Dim child As New TestChild
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         m_Context.Communication.WarmstartDelay = 1000
+        ' The first request is a write, answered while a monitor is attached.
+        Dim monitor As New CMonitor(m_Context)
         Connect(dtm, child)
         child.Response(1)
+        Assert.True(dtm.TransactionRequest("t129", Transaction(129, "123401C002ABCD")))
         Assert.True(dtm.TransactionRequest("t0", Transaction(0, "")))
         Assert.True(dtm.TransactionRequest("t59", Transaction(59, "0102")))
-        Assert.True(dtm.TransactionRequest("t129", Transaction(129, "123401C002ABCD")))
         Assert.True(dtm.TransactionRequest("t128", Transaction(128, "123401C000")))
         Assert.True(dtm.TransactionRequest("t7", Transaction(7, "")))
         Assert.True(dtm.TransactionRequest("warm", Transaction(128, "800000C000")))
-        Assert.Equal("FE26A5050501021000123456", ByteArray(child.Response(2), "t0", 0))
-        Assert.Equal("0102", ByteArray(child.Response(3), "t59", 0))
-        Assert.Equal("123401C002", ByteArray(child.Response(4), "t129", 0))
+        Assert.Equal("123401C002", ByteArray(child.Response(2), "t129", 0))
+        Assert.Equal("FE26A5050501021000123456", ByteArray(child.Response(3), "t0", 0))
+        Assert.Equal("0102", ByteArray(child.Response(4), "t59", 0))
         Assert.Equal("123401C002ABCD", ByteArray(child.Response(5), "t128", 0))
         Assert.Equal("", ByteArray(child.Response(6), "t7", 50))
         Assert.Equal("", ByteArray(child.Response(7), "warm", 1))
@@ -279,6 +281,13 @@ Public Class Jobs
         CDtmMain.UnregisterFunction(GetType(CDtmMain))
         Assert.Null(Registry.ClassesRoot.OpenSubKey(key))
         Assert.Equal(CFdtRegisterServices.RTCommProtocolId.None, CFdtRegisterServices.GetRegisteredCommProtocolId(GetType(CDtmMain)))
+        ' Another protocol is registered in place of HART.
+        Registry.ClassesRoot.CreateSubKey(key).Close()
+        CFdtRegisterServices.Register(GetType(CDtmMain), CFdtRegisterServices.RTCommProtocolId.ProfibusDpv1)
+        Assert.Equal(CFdtRegisterServices.RTCommProtocolId.ProfibusDpv1 Or CFdtRegisterServices.RTCommProtocolId.FdtDtm Or
+                     CFdtRegisterServices.RTCommProtocolId.FdtChannel Or CFdtRegisterServices.RTCommProtocolId.FdtCommunicationDtm,
+                     CFdtRegisterServices.GetRegisteredCommProtocolId(GetType(CDtmMain)))
+        CDtmMain.UnregisterFunction(GetType(CDtmMain))
 
         Dim controlKey As String = "CLSID\" & GetType(CDtmGUIControl).GUID.ToString("B")
         Registry.ClassesRoot.CreateSubKey(controlKey).Close()

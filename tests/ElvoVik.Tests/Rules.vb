@@ -69,6 +69,25 @@ Public Class Rules
     End Sub
 
     <Fact>
+    Public Sub ReadAndDisconnectAfterAnotherDtmReleasedTheDriverGetCommunicationErrors()
+        Dim child As New TestChild
+        Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
+        Connect(dtm, child)
+        child.Response(1)
+        Dim otherContext As CDtmContext = Nothing
+        Dim other As CFdtInterfaces = StartDtm(New TestFrame, otherContext)
+        Assert.True(other.SetCommunication(Nothing))
+        Assert.True(other.ReleaseCommunication())
+        ' The first read gets no adapter reply at all.
+        Assert.True(dtm.TransactionRequest("t1", Transaction(128, "123401C000")))
+        Assert.Contains("errorReason=""Error Code = 100109 (Adapter not ready for use)""", child.Response(2))
+        Assert.True(dtm.DisconnectRequest("d1", "<FDT/>"))
+        Dim response As String = child.Response(3, 15)
+        Assert.StartsWith("Disconnect d1 ", response)
+        Assert.Contains("errorReason=""CGDCComm.DisconnectAdapter failed. Error code = 100006", response)
+    End Sub
+
+    <Fact>
     Public Sub ReadOfAnUnknownObjectAndADelayedResponse()
         Environment.SetEnvironmentVariable("SYSALIX_DELAYED_OBJECTS", "100,4661")
         Dim child As New TestChild

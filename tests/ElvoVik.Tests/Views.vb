@@ -42,6 +42,12 @@ Public Class Views
         Assert.True(control.PrepareToRelease())
         Assert.True(m_Frame.HasEvent("OnApplicationClosed inv1"))
         window.Close()
+
+        ' A function id without a view opens no view, and the control is still released.
+        Dim other As CDtmGUIControl = CType(CreateObject("ElvoVik.CDtmGUIControl"), CDtmGUIControl)
+        Assert.True(other.Init("inv2", FunctionCallOf(9), CType(dtm, IDtm)))
+        Assert.True(other.PrepareToRelease())
+        Assert.True(m_Frame.HasEvent("OnApplicationClosed inv2"))
     End Sub
 
     <Fact>
@@ -66,6 +72,11 @@ Public Class Views
         view.OnCancel()
         Assert.Equal(2, m_Context.Communication.CommunicationRetries)
         Assert.Equal(2000, m_Context.Communication.DRDelay)
+
+        ' The second adapter stays selected when the rescan finds none; a view opened then shows the placeholder.
+        Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "0")
+        view.btnUpdate.PerformClick()
+        Assert.Equal({"No Adapter connected"}, New CParameter(m_Context).cbxSelectedAdapter.Items.Cast(Of String))
 
         Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "1")
         view.btnUpdate.PerformClick()
@@ -142,6 +153,8 @@ Public Class Views
         view.btn_Clear.PerformClick()
         Assert.Equal(1, grid.Rows.Count)
         window.Close()
+        ' The designer's monitor, without a context, is disposed as well.
+        Call New CMonitor().Dispose()
     End Sub
 
     ''' <summary>Runs the action and answers the save dialog it opens with the file name.</summary>
