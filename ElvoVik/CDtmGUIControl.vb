@@ -1,5 +1,4 @@
 Imports FDTComRegUtil.FDT12
-Imports Jigfdt.Fdt100.Types
 Imports Jigfdt.Fdt100
 Imports System.Runtime.InteropServices
 Imports System.Xml

@@ -1,5 +1,3 @@
-Imports Fdt
-Imports FDT100
 Imports SYSALIXCommDrv
 Imports System.Runtime.InteropServices
 Imports System.Reflection

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports Jigfdt.FDT10
 
 Imports System.Reflection
 Imports System.Xml

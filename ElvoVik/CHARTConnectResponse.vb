@@ -2,7 +2,6 @@ Imports System
 Imports System.Xml
 Imports System.IO
 
-Imports Jigfdt.FDT10
 Imports System.Reflection
 
 ''' -----------------------------------------------------------------------------

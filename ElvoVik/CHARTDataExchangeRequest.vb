@@ -1,7 +1,6 @@
 Imports System
 Imports System.Xml
 Imports System.IO
-Imports Jigfdt.FDT10
 
 ''' <summary>
 ''' Wraps one incoming fieldbus data exchange request frame; every value is read once in the
