@@ -712,11 +712,11 @@ Public Class CCommunicator
 
                         ' Only 100108 is retried; every other nonzero code is turned into a
                         ' reply here, and the Select is left without retrying.
-                        If intResult <> 100108 Then
+                        If intResult <> SysalixEventCode.SYSALIX_ERROR_ADAPTER_NOT_LOGGED_IN Then
 
                             ' 100208 gives an empty reply with data status 1 instead of a
                             ' communication error telegram.
-                            If intResult = 100208 Then
+                            If intResult = SysalixEventCode.SYSALIX_ERROR_ACYCLIC_OPERATION Then
 
                                 '*** Vendor specific error in response code
                                 byDataStatus = 1
@@ -753,7 +753,7 @@ Public Class CCommunicator
                                 '*** Convert the response to a HART response telegram
                                 strResponse = m_ActualRequest.GetHARTResponse(strData, byCodeStatus, byDataStatus)
 
-                            ElseIf intResult = 200212 AndAlso m_ResponseValue.Response.controlByte = 130 Then
+                            ElseIf intResult = SysalixEventCode.SYSALIX_WARNING_ERROR_CODE_IN_RESPONSE AndAlso m_ResponseValue.Response.controlByte = 130 Then
 
                                 ' 200212 with control byte 130 gives empty data with data
                                 ' status 6.
@@ -953,7 +953,7 @@ Public Class CCommunicator
             End While
 
             'Device will Acyclic before giving a comm response... So wait..
-            If m_ResponseValue.Response.error <> 200212 And m_ResponseValue.Response.controlByte <> 136 Then
+            If m_ResponseValue.Response.error <> SysalixEventCode.SYSALIX_WARNING_ERROR_CODE_IN_RESPONSE And m_ResponseValue.Response.controlByte <> 136 Then
                 If m_ResponseValue.Response.error <> 0 Then
                     a_Cmd0Data = ""
                     ReadCmd0 = m_ResponseValue.Response.error
@@ -1174,10 +1174,10 @@ Public Class CCommunicator
                     If Not m_DtmContext.MonitorCtrl Is Nothing Then m_DtmContext.MonitorCtrl.MonitorSysalixResp(a_SysalixReq, True, _
                                                              m_ResponseValue.Response, "")
 
-                    strControl = Hex(m_ResponseValue.Response.controlByte).PadLeft(2, Chr(48))
-                    strNoOfBytes = Hex(m_ResponseValue.Response.dataCount).PadLeft(2, Chr(48))
-                    Dim strObject As String = Hex(a_SysalixReq.ObjectNo).PadLeft(4, Chr(48))
-                    Dim strSubNo As String = Hex(a_SysalixReq.SubNo).PadLeft(2, Chr(48))
+                    strControl = Hex(m_ResponseValue.Response.controlByte).PadLeft(2, "0"c)
+                    strNoOfBytes = Hex(m_ResponseValue.Response.dataCount).PadLeft(2, "0"c)
+                    Dim strObject As String = Hex(a_SysalixReq.ObjectNo).PadLeft(4, "0"c)
+                    Dim strSubNo As String = Hex(a_SysalixReq.SubNo).PadLeft(2, "0"c)
                     strData = ByteArrayToHexString(m_ResponseValue.Response.data, m_ResponseValue.Response.dataCount)
 
                     ' Layout is object (4 hex digits), subindex (2), control byte (2), data
@@ -1246,10 +1246,10 @@ Public Class CCommunicator
                 ' A write has no reply; the monitor shows a broadcast without response data.
                 If Not m_DtmContext.MonitorCtrl Is Nothing Then m_DtmContext.MonitorCtrl.MonitorSysalixResp(a_SysalixReq, True, _
                                                          Nothing, "")
-                strObject = Hex(a_SysalixReq.ObjectNo).PadLeft(4, Chr(48))
-                strSubNo = Hex(a_SysalixReq.SubNo).PadLeft(2, Chr(48))
-                strControl = Hex(a_SysalixReq.ControlByte).PadLeft(2, Chr(48))
-                strNoOfBytes = Hex(a_SysalixReq.NoOfBytes).PadLeft(2, Chr(48))
+                strObject = Hex(a_SysalixReq.ObjectNo).PadLeft(4, "0"c)
+                strSubNo = Hex(a_SysalixReq.SubNo).PadLeft(2, "0"c)
+                strControl = Hex(a_SysalixReq.ControlByte).PadLeft(2, "0"c)
+                strNoOfBytes = Hex(a_SysalixReq.NoOfBytes).PadLeft(2, "0"c)
 
                 ' The reply echoes the request's own object, subindex, control byte and byte
                 ' count, not data from the device. Object 32768, subindex 0, control 3 and

@@ -328,9 +328,9 @@ Public Class CFdtRegisterServices
             ' The CLSID key must already exist, as in RegisterFdtGUI. The TypeLib default value is
             ' the assembly's type library GUID in braces.
             FdtDtmKey = GetMyRegistryKey(t, True)
-            FdtDtmKey.CreateSubKey("Implemented Categories\{036D1490-387B-11D4-86E1-00E0987270B9}").Close()
-            FdtDtmKey.CreateSubKey("Implemented Categories\{036D1493-387B-11D4-86E1-00E0987270B9}").Close()
-            FdtDtmKey.CreateSubKey("Implemented Categories\{036D1494-387B-11D4-86E1-00E0987270B9}").Close()
+            FdtDtmKey.CreateSubKey("Implemented Categories\{" & FDT_DTM_GUID & "}").Close()
+            FdtDtmKey.CreateSubKey("Implemented Categories\{" & FDT_DTM_CHANNEL_GUID & "}").Close()
+            FdtDtmKey.CreateSubKey("Implemented Categories\{" & FDT_DTM_COMMUNICATION_GUID & "}").Close()
             FdtDtmKey.CreateSubKey("Implemented Categories\{036D1495-387B-11D4-86E1-00E0987270B9}").Close()
 
             ' The DTM categories above are those of this communication DTM; the protocol categories

@@ -161,7 +161,7 @@ Public Class CMonitor
         ' As in MonitorHARTReq, a_Request is read even on failure.
         dataTXT = "InvokeId = """ & a_Request.InvokeId & """" & vbCrLf & _
                   "Command No. = """ & a_Request.CommandNo.ToString & """" & vbCrLf & _
-                  "Response Code = """ & a_RespCode.ToString & """" & Chr(9) & "Status = """ & a_Status.ToString & """" & vbCrLf & _
+                  "Response Code = """ & a_RespCode.ToString & """" & vbTab & "Status = """ & a_Status.ToString & """" & vbCrLf & _
                   "Communication Data = """ & a_HARTRespData & """"
         Dim dataArray As String() = {flxMonitorValues.Rows.Count.ToString, "HART", "OnTransactionResponse()", CStr(IIf(a_Success, "successful", "failed")), CStr(IIf(a_Success, dataTXT, a_ErrorData))}
         Dim retRow As C1.Win.C1FlexGrid.Row
@@ -189,9 +189,9 @@ Public Class CMonitor
         Dim dataTXT As String
         ' Read from a_Request regardless of a_Success. The byte count is passed separately from
         ' the array to the hex conversion.
-        dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & Chr(9) & Chr(9) & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
-                  "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & Chr(9) & Chr(9) & "Ctrl Byte: " & a_Request.ControlByte.ToString & vbCrLf & _
-                  "No. of Bytes: " & a_Request.NoOfBytes.ToString & Chr(9) & Chr(9) & "Data: " & ByteArrayToHexString(a_Request.CommunicationData, a_Request.NoOfBytes)
+        dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & vbTab & vbTab & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
+                  "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & vbTab & vbTab & "Ctrl Byte: " & a_Request.ControlByte.ToString & vbCrLf & _
+                  "No. of Bytes: " & a_Request.NoOfBytes.ToString & vbTab & vbTab & "Data: " & ByteArrayToHexString(a_Request.CommunicationData, a_Request.NoOfBytes)
         Dim dataArray As String() = {flxMonitorValues.Rows.Count.ToString, "SYSALIX", "TransactionRequest", CStr(IIf(a_Success, "successful", "failed")), CStr(IIf(a_Success, dataTXT, a_ErrorData))}
         Dim retRow As C1.Win.C1FlexGrid.Row
         retRow = flxMonitorValues.AddItem(dataArray)
@@ -220,9 +220,9 @@ Public Class CMonitor
         If a_Success = True Then
             'on read requests
             If a_Request.MessageType = TAcyclicRequestType.STANDARD_REQUEST Then
-                dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & Chr(9) & Chr(9) & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
-                          "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & Chr(9) & "Ctrl Byte: " & a_SysalixRespData.controlByte.ToString & vbCrLf & _
-                          "No. of Bytes: " & a_SysalixRespData.dataCount.ToString & Chr(9) & "Data: " & ByteArrayToHexString(a_SysalixRespData.data, a_SysalixRespData.dataCount)
+                dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & vbTab & vbTab & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
+                          "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & vbTab & "Ctrl Byte: " & a_SysalixRespData.controlByte.ToString & vbCrLf & _
+                          "No. of Bytes: " & a_SysalixRespData.dataCount.ToString & vbTab & "Data: " & ByteArrayToHexString(a_SysalixRespData.data, a_SysalixRespData.dataCount)
             Else
                 'on broadcast request
                 dataTXT = "Broadcast successfully send."

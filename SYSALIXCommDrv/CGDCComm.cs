@@ -737,9 +737,8 @@ namespace SYSALIXCommDrv
         public Boolean AcyclicOperationPending()
         {
             ushort uRetVal = BGDC_AcyclicCommunicationStatus(0);
-            // MAX_SIZE_OF_ACYCLIC_DATA is 128, which is 0x0080, the same pending bit that
-            // GetCommunicationStatus reads for AcyclicOperationPending.
-            if ((uRetVal & MAX_SIZE_OF_ACYCLIC_DATA) == MAX_SIZE_OF_ACYCLIC_DATA)
+            // The same pending bit that GetCommunicationStatus reads for AcyclicOperationPending.
+            if ((uRetVal & 0x0080) == 0x0080)
             {
                 return true;
             }
