@@ -259,8 +259,7 @@ Public Class CDtmContext
             Dim filename As String = m_AppPath + "\XMLData\ElvoVik.xml"
             sr = New StreamReader(filename)
             doc = New XmlDocument()
-            Dim str As String = sr.ReadToEnd()
-            doc.LoadXml(str)
+            doc.LoadXml(sr.ReadToEnd())
             nodes = doc.GetElementsByTagName("Trace")
             ' An unknown destination or filter text leaves that setting at its current value.
             Select Case nodes(0).Attributes.GetNamedItem("destination").Value

@@ -271,7 +271,7 @@ Public Class CFdtRegisterServices
         For index = 0 To m_CategoryTable.Length - 1
             With m_CategoryTable(index)
                 If IsCategoryRegistered(aDtmKey, .GUID) Then
-                    commProt = CType(commProt Or .EnumId, RTCommProtocolId)
+                    commProt = commProt Or .EnumId
                 End If
             End With
         Next

@@ -97,11 +97,9 @@ Public Class CFdtInterfaces
   ''' Returns 0 on every call, including the exception path, and no change tracking is kept.
   ''' </summary>
   Public Function IsDirty() As Integer Implements Jigfdt.COMInterop.UCOMIPersistStreamInit.IsDirty
-    Dim m_Value As Integer
     m_DtmContext.Tracer.EnterMethod(MethodInfo.GetCurrentMethod)
     Try
-      m_Value = 0
-      Return m_Value
+      Return 0
     Catch ex As Exception
       m_DtmContext.Tracer.TraceException(MethodInfo.GetCurrentMethod, ex, True)
     Finally
@@ -1072,7 +1070,7 @@ Public Class CFdtInterfaces
       m_DtmContext.Tracer.TraceException(MethodInfo.GetCurrentMethod, ex, True)
       Return False
     Finally
-      m_DtmContext.Tracer.LeaveMethod(MethodInfo.GetCurrentMethod, CBool((ValidateAddChild)))
+      m_DtmContext.Tracer.LeaveMethod(MethodInfo.GetCurrentMethod, ValidateAddChild)
     End Try
   End Function
 
@@ -1102,7 +1100,7 @@ Public Class CFdtInterfaces
       m_DtmContext.Tracer.TraceException(MethodInfo.GetCurrentMethod, ex, True)
       Return False
     Finally
-      m_DtmContext.Tracer.LeaveMethod(MethodInfo.GetCurrentMethod, CBool((ValidateRemoveChild)))
+      m_DtmContext.Tracer.LeaveMethod(MethodInfo.GetCurrentMethod, ValidateRemoveChild)
     End Try
   End Function
 #End Region

@@ -58,7 +58,7 @@ Public Class CHARTConnectResponse
             ' between replies, and it keeps the tag of the last request.
             ConnectResponse = m_HARTConnectResp.GetElementsByTagName("ConnectResponse")
 
-            ConnectResponse(0).Attributes.GetNamedItem("fdt:tag").Value() = ConnectRequest(0).Attributes.GetNamedItem("fdt:tag").Value()
+            ConnectResponse(0).Attributes.GetNamedItem("fdt:tag").Value = ConnectRequest(0).Attributes.GetNamedItem("fdt:tag").Value
             Return AddCrLf(m_HARTConnectResp.OuterXml)
         Catch ex As Exception
 

@@ -190,7 +190,7 @@ Public Class CMonitor
         ' Read from a_Request regardless of a_Success. The byte count is passed separately from
         ' the array to the hex conversion.
         dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & vbTab & vbTab & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
-                  "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & vbTab & vbTab & "Ctrl Byte: " & a_Request.ControlByte.ToString & vbCrLf & _
+                  "Msg Type: " & a_Request.MessageType.ToString & vbTab & vbTab & "Ctrl Byte: " & a_Request.ControlByte.ToString & vbCrLf & _
                   "No. of Bytes: " & a_Request.NoOfBytes.ToString & vbTab & vbTab & "Data: " & ByteArrayToHexString(a_Request.CommunicationData, a_Request.NoOfBytes)
         Dim dataArray As String() = {flxMonitorValues.Rows.Count.ToString, "SYSALIX", "TransactionRequest", CStr(IIf(a_Success, "successful", "failed")), CStr(IIf(a_Success, dataTXT, a_ErrorData))}
         Dim retRow As C1.Win.C1FlexGrid.Row
@@ -221,7 +221,7 @@ Public Class CMonitor
             'on read requests
             If a_Request.MessageType = TAcyclicRequestType.STANDARD_REQUEST Then
                 dataTXT = "Obj. No.: " & a_Request.ObjectNo.ToString & vbTab & vbTab & "Sub No.: " & a_Request.SubNo.ToString & vbCrLf & _
-                          "Msg Type: " & CType(a_Request.MessageType, TAcyclicRequestType).ToString & vbTab & "Ctrl Byte: " & a_SysalixRespData.controlByte.ToString & vbCrLf & _
+                          "Msg Type: " & a_Request.MessageType.ToString & vbTab & "Ctrl Byte: " & a_SysalixRespData.controlByte.ToString & vbCrLf & _
                           "No. of Bytes: " & a_SysalixRespData.dataCount.ToString & vbTab & "Data: " & ByteArrayToHexString(a_SysalixRespData.data, a_SysalixRespData.dataCount)
             Else
                 'on broadcast request
@@ -271,13 +271,13 @@ Public Class CMonitor
     ''' </summary>
     Private Sub SetLanguage()
         Dim translator As CTranslator = m_DtmContext.Translator
-        chk_FdtMess.Text = CStr(translator.GetEntry("lbl_ShowFdtMes"))
-        chk_SysalixMess.Text = CStr(translator.GetEntry("lbl_ShowSysalixMess"))
-        chk_HartMess.Text = CStr(translator.GetEntry("lbl_ShowHartMes"))
-        lbl_Path.Text = CStr(translator.GetEntry("lbl_Path"))
-        btn_AutoSize.Text = CStr(translator.GetEntry("btn_Autosize"))
-        btn_Clear.Text = CStr(translator.GetEntry("btn_Clear"))
-        btn_Save.Text = CStr(translator.GetEntry("btn_Save"))
+        chk_FdtMess.Text = translator.GetEntry("lbl_ShowFdtMes")
+        chk_SysalixMess.Text = translator.GetEntry("lbl_ShowSysalixMess")
+        chk_HartMess.Text = translator.GetEntry("lbl_ShowHartMes")
+        lbl_Path.Text = translator.GetEntry("lbl_Path")
+        btn_AutoSize.Text = translator.GetEntry("btn_Autosize")
+        btn_Clear.Text = translator.GetEntry("btn_Clear")
+        btn_Save.Text = translator.GetEntry("btn_Save")
     End Sub
 
 #Region " Eventhandler "

@@ -29,8 +29,7 @@ Public Module [Global]
 
       ' Odd-length or empty input returns an empty array instead of raising an error.
       If a_HexStr.Length Mod 2 > 0 Or a_HexStr.Length = 0 Then
-         Dim oEmptyArray As Byte() = {}
-         Return oEmptyArray
+         Return New Byte() {}
       End If
 
       ' The length is even here, so the division is exact. "0AFF" has length 4, giving upper bound

@@ -480,7 +480,7 @@ namespace SYSALIXCommDrv
                     // Only the exact version string held in SUPPORTED_BASIC_SYSALIX_VERSION is
                     // accepted, after trimming padding from the buffer; any other version aborts
                     // construction.
-                    if (!(m_BasicSYSALIXVersion == SUPPORTED_BASIC_SYSALIX_VERSION))
+                    if (m_BasicSYSALIXVersion != SUPPORTED_BASIC_SYSALIX_VERSION)
                     {
                         throw new System.Exception("Version of BasicSYSALIX.dll is not supported!");
                     }
