@@ -549,12 +549,12 @@ Public Class CCommunicator
             Dim intResult As Integer
 
             '*** Read the response telegram
-            Dim diconnRespFile As StreamReader = New StreamReader(m_DtmContext.AppPath & "\" & _
+            Dim disconnRespFile As StreamReader = New StreamReader(m_DtmContext.AppPath & "\" & _
                             "XMLData\HARTDisconnectResponse.xml")
             ' The disconnect reply is read from XMLData\HARTDisconnectResponse.xml under
             ' AppPath and sent unchanged on success.
-            strDiscRespTelegram = diconnRespFile.ReadToEnd()
-            diconnRespFile.Close()
+            strDiscRespTelegram = disconnRespFile.ReadToEnd()
+            disconnRespFile.Close()
 
             'All acyclic operations needs to be completed before disconnect is granted
             Do While (m_SysalixComm.AcyclicOperationPending)

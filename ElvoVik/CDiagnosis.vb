@@ -45,20 +45,20 @@ Public Class CDiagnosis
     Private Sub SetLanguage()
 
         'Short cut
-        Dim m_Translator As CTranslator = m_DtmContext.Translator
+        Dim translator As CTranslator = m_DtmContext.Translator
 
-        lblAdapterInfo.Text = m_Translator.GetEntry("lbl_AdapterInformation")
-        lblCommStatus.Text = m_Translator.GetEntry("lbl_CommunicationStatus")
-        lblConnectionStatus.Text = m_Translator.GetEntry("lbl_ConnectionStatus")
-        lblDiagnosis.Text = m_Translator.GetEntry("lbl_Diagnosis")
-        lblFwVersion.Text = m_Translator.GetEntry("lbl_FwVersion")
-        lblHexPort.Text = m_Translator.GetEntry("lbl_HexPort")
-        lblType.Text = m_Translator.GetEntry("lbl_Type")
-        lblUsbName.Text = m_Translator.GetEntry("lbl_UsbName")
-        lblUsbNo.Text = m_Translator.GetEntry("lbl_UsbNo")
+        lblAdapterInfo.Text = translator.GetEntry("lbl_AdapterInformation")
+        lblCommStatus.Text = translator.GetEntry("lbl_CommunicationStatus")
+        lblConnectionStatus.Text = translator.GetEntry("lbl_ConnectionStatus")
+        lblDiagnosis.Text = translator.GetEntry("lbl_Diagnosis")
+        lblFwVersion.Text = translator.GetEntry("lbl_FwVersion")
+        lblHexPort.Text = translator.GetEntry("lbl_HexPort")
+        lblType.Text = translator.GetEntry("lbl_Type")
+        lblUsbName.Text = translator.GetEntry("lbl_UsbName")
+        lblUsbNo.Text = translator.GetEntry("lbl_UsbNo")
 
-        CCommStatus1.SetLanguage(m_Translator)
-        CConnectionStatus1.SetLanguage(m_Translator)
+        CCommStatus1.SetLanguage(translator)
+        CConnectionStatus1.SetLanguage(translator)
     End Sub
 
     ''' <summary>

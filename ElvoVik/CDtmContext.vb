@@ -109,11 +109,11 @@ Public Class CDtmContext
         Dim buttons() As String = New String() {}
         Dim doc As XmlDocument
         Dim nodes As XmlNodeList
-        Dim sw As New StreamReader(m_AppPath + "\XMLData\UserMessage.xml")
+        Dim sr As New StreamReader(m_AppPath + "\XMLData\UserMessage.xml")
         Dim xmldoc As New XmlDocument
 
-        xmldoc.LoadXml(sw.ReadToEnd())
-        sw.Close()
+        xmldoc.LoadXml(sr.ReadToEnd())
+        sr.Close()
 
         nodes = xmldoc.GetElementsByTagName("TextLine")
         ' Only the first TextLine and first FDTUserMessage of the template are filled. The

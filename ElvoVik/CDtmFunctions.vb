@@ -22,9 +22,9 @@ Public Class CDtmFunctions
     End Sub
 
     Private Sub LoadDtmFunctions()
-        Dim sw As New StreamReader(m_DtmContext.AppPath + "\XMLData\DtmFunctions.xml")
-        m_DtmFunctionsXml = sw.ReadToEnd()
-        sw.Close()
+        Dim sr As New StreamReader(m_DtmContext.AppPath + "\XMLData\DtmFunctions.xml")
+        m_DtmFunctionsXml = sr.ReadToEnd()
+        sr.Close()
 
         m_DtmFunctions = New XmlDocument
         m_DtmFunctions.LoadXml(m_DtmFunctionsXml)

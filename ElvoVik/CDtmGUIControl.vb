@@ -107,17 +107,17 @@ Partial Public Class CDtmGUIControl
             IdentificationArea.BackColor = Color.White
 
             'Set the company logo
-            Dim a_TempFilePath As String
+            Dim imagePath As String
             ' If this file is missing, Image.FromFile throws and the labels, the application
             ' control and the translations are all skipped, and Init returns False.
-            a_TempFilePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "krohnelogo.jpg")
+            imagePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "krohnelogo.jpg")
 
-            CompanyLogo.Image = Image.FromFile(a_TempFilePath)
+            CompanyLogo.Image = Image.FromFile(imagePath)
 
             'Set the device image
-            a_TempFilePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "device.gif")
+            imagePath = IO.Path.Combine(CType(m_IDtm, CDtmMain).DtmContext.AppPath, "Resources", "device.gif")
 
-            DeviceImage.Image = Image.FromFile(a_TempFilePath)
+            DeviceImage.Image = Image.FromFile(imagePath)
 
 
             'Set the device name, version and description
@@ -168,22 +168,20 @@ Partial Public Class CDtmGUIControl
         ' Only the first FDTFunctionCall element is read, and the attribute is matched by its
         ' qualified name, so the prefix must be "func". For example, func:functionId="12" gives
         ' 12.
-        Dim m_XmlDoc As XmlDocument
-        Dim m_FunctionId As Integer
-        Dim m_XmlNods As Xml.XmlNodeList
-        Dim m_FdtFunctionCall As String
+        Dim xmlDoc As XmlDocument
+        Dim xmlNodes As Xml.XmlNodeList
+        Dim functionIdText As String
 
-        m_XmlDoc = New System.Xml.XmlDocument()
-        m_XmlDoc.LoadXml(a_FunctionCall)
-        m_XmlNods = m_XmlDoc.GetElementsByTagName("FDTFunctionCall")
+        xmlDoc = New System.Xml.XmlDocument()
+        xmlDoc.LoadXml(a_FunctionCall)
+        xmlNodes = xmlDoc.GetElementsByTagName("FDTFunctionCall")
 
         'Get FdtFunctionId
-        m_FdtFunctionCall = m_XmlNods(0).Attributes.GetNamedItem("func:functionId").Value
+        functionIdText = xmlNodes(0).Attributes.GetNamedItem("func:functionId").Value
         ' GetFunctionId runs outside the Try in InitializeCtrl, so malformed XML, a missing
         ' FDTFunctionCall element or functionId attribute, or a non-numeric id throws to Init,
         ' which returns False.
-        m_FunctionId = Integer.Parse(m_FdtFunctionCall)
-        Return m_FunctionId
+        Return Integer.Parse(functionIdText)
 
     End Function
 

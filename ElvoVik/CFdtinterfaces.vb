@@ -42,7 +42,7 @@ Public Class CFdtInterfaces
     End Get
   End Property
 
-#Region " IUCombIPersistStreamInit interface implementation"
+#Region " UCOMIPersistStreamInit interface implementation"
   ''' <summary>
   ''' The ID comes from the runtime type, so a derived class reports its own GUID rather than this
   ''' class's.
@@ -108,46 +108,46 @@ Public Class CFdtInterfaces
   End Function
 
   Public Sub Load(ByVal pStm As System.Runtime.InteropServices.UCOMIStream) Implements Jigfdt.COMInterop.UCOMIPersistStreamInit.Load
-    Dim m_Local As Object
+    Dim bytesRead As Object
     Dim gHandle As GCHandle
-    Dim m_Buffer() As Byte
-    Dim ChildExtension As String = ""
+    Dim buffer() As Byte
+    Dim childTag As String = ""
     m_DtmContext.Tracer.EnterMethod(MethodInfo.GetCurrentMethod)
 
     Try
       If (m_DtmContext.DtmState = TDtmState.dsUp) Or (m_DtmContext.DtmState = TDtmState.dsZombie) Then
-        m_Local = 0
+        bytesRead = 0
         ' The boxed zero is pinned so its address stays fixed while the stream writes its byte
         ' count there. Finally frees the handle. IsAllocated covers the path where the state
         ' check failed and nothing was pinned.
-        gHandle = GCHandle.Alloc(m_Local, GCHandleType.Pinned)
+        gHandle = GCHandle.Alloc(bytesRead, GCHandleType.Pinned)
 
         ' The state changes before any byte is read, so a Read that throws still leaves the DTM
         ' in ExistingCreated; the exception is only traced.
         m_DtmContext.SetDtmState(TDtmState.dsExistingCreated)
 
         ' Read Properties from Stream
-        ReDim m_Buffer(41)
+        ReDim buffer(41)
         ' Reads the fixed 42-byte record; ReDim 41 gives indices 0 to 41. The byte order must
         ' match Save exactly: 0 adapter index, 1 retries, 2 warmstart delay, 3 to 40 child tag
         ' characters, 41 DR delay.
-        pStm.Read(m_Buffer, m_Buffer.Length, gHandle.AddrOfPinnedObject)
-        m_DtmContext.Communication.AdapterIndex = m_Buffer(0)
-        m_DtmContext.Communication.CommunicationRetries = m_Buffer(1)
+        pStm.Read(buffer, buffer.Length, gHandle.AddrOfPinnedObject)
+        m_DtmContext.Communication.AdapterIndex = buffer(0)
+        m_DtmContext.Communication.CommunicationRetries = buffer(1)
         ' Stored in units of 1000, so a stored 5 gives a WarmstartDelay of 5000.
-        m_DtmContext.Communication.WarmstartDelay = m_Buffer(2) * 1000
+        m_DtmContext.Communication.WarmstartDelay = buffer(2) * 1000
         ' Bytes 3 to 40 hold 38 characters, the length of a braced GUID text such as the
         ' all-zero one below. Each byte becomes one character through Chr.
         For i As Integer = 3 To 40
-          ChildExtension &= Chr(m_Buffer(i))
+          childTag &= Chr(buffer(i))
         Next
         ' The all-zero GUID text marks no child. In that case m_ChildSystemTag keeps its current
         ' value, which is empty on a fresh instance.
-        If ChildExtension <> "{00000000-0000-0000-0000-000000000000}" Then
-          m_ChildSystemTag = ChildExtension
+        If childTag <> "{00000000-0000-0000-0000-000000000000}" Then
+          m_ChildSystemTag = childTag
         End If
         ' Stored in units of 500, so a stored 4 gives a DRDelay of 2000.
-        m_DtmContext.Communication.DRDelay = m_Buffer(41) * 500
+        m_DtmContext.Communication.DRDelay = buffer(41) * 500
 
       Else
         m_DtmContext.Tracer.TraceError(MethodInfo.GetCurrentMethod, "Call of method does not fit to FDT state.", True)
@@ -162,10 +162,10 @@ Public Class CFdtInterfaces
   End Sub
 
   Public Sub Save(ByVal pStm As System.Runtime.InteropServices.UCOMIStream, ByVal fClearDirty As Boolean) Implements Jigfdt.COMInterop.UCOMIPersistStreamInit.Save
-    Dim m_Local As Object
+    Dim bytesWritten As Object
     Dim gHandle As GCHandle
-    Dim m_Buffer() As Byte
-    Dim ChildExtension As String = "{00000000-0000-0000-0000-000000000000}"
+    Dim buffer() As Byte
+    Dim childTag As String = "{00000000-0000-0000-0000-000000000000}"
 
     m_DtmContext.Tracer.EnterMethod(MethodInfo.GetCurrentMethod)
     Try
@@ -175,32 +175,32 @@ Public Class CFdtInterfaces
       Or m_DtmContext.DtmState = TDtmState.dsOnline Or m_DtmContext.DtmState = TDtmState.dsGoingOnline _
       Or m_DtmContext.DtmState = TDtmState.dsCommunicationSet) Then
 
-        m_Local = 0
-        gHandle = GCHandle.Alloc(m_Local, GCHandleType.Pinned)
+        bytesWritten = 0
+        gHandle = GCHandle.Alloc(bytesWritten, GCHandleType.Pinned)
 
         ' Same 42-byte layout as Load. Every byte is filled before the single Write at the end,
         ' so an exception in any conversion leaves the stream untouched and is only traced.
-        ReDim m_Buffer(41)
+        ReDim buffer(41)
         ' Write Properties on Stream
-        m_Buffer(0) = m_DtmContext.Communication.AdapterIndex
-        m_Buffer(1) = m_DtmContext.Communication.CommunicationRetries
+        buffer(0) = m_DtmContext.Communication.AdapterIndex
+        buffer(1) = m_DtmContext.Communication.CommunicationRetries
         ' The quotient is a Double that is rounded into the byte with round-half-to-even, so
         ' 3000 gives 3, 2500 gives 2 and 3500 gives 4. Values from 255500 up overflow the byte.
         ' Only multiples of 1000 survive a save and reload unchanged.
-        m_Buffer(2) = m_DtmContext.Communication.WarmstartDelay / 1000
+        buffer(2) = m_DtmContext.Communication.WarmstartDelay / 1000
         ' With no child, the all-zero GUID text is written, and Load treats it as no child.
         If m_ChildSystemTag <> String.Empty Then
-          ChildExtension = m_ChildSystemTag
+          childTag = m_ChildSystemTag
         End If
         ' Exactly 38 characters are taken from the tag. A shorter tag throws before Write, and a
         ' longer one is cut to its first 38.
         For i As Integer = 3 To 40
-          m_Buffer(i) = Asc(ChildExtension.Chars(i - 3))
+          buffer(i) = Asc(childTag.Chars(i - 3))
         Next
         ' Same rounding with a step of 500: 1250 gives 2 and reloads as 1000. Values from 127750
         ' up overflow the byte.
-        m_Buffer(41) = m_DtmContext.Communication.DRDelay / 500
-        pStm.Write(m_Buffer, m_Buffer.Length, gHandle.AddrOfPinnedObject)
+        buffer(41) = m_DtmContext.Communication.DRDelay / 500
+        pStm.Write(buffer, buffer.Length, gHandle.AddrOfPinnedObject)
       Else
         m_DtmContext.Tracer.TraceError(MethodInfo.GetCurrentMethod, "Call of method does not fit to FDT state.", True)
       End If

@@ -18,15 +18,15 @@ Public Class CGDCAbort
     End Sub
     Private Sub LoadAbort()
 
-        Dim HartBaseResponseFile As String
+        Dim SysalixAbortFile As String
 
         Try
             Dim FileInput As StreamReader = New StreamReader(m_DtmContext.AppPath & "\XMLData\SYSALIXAbort.xml")
-            HartBaseResponseFile = FileInput.ReadToEnd()
+            SysalixAbortFile = FileInput.ReadToEnd()
             FileInput.Close()
 
             m_SysalixAbort = New XmlDocument
-            m_SysalixAbort.LoadXml(HartBaseResponseFile)
+            m_SysalixAbort.LoadXml(SysalixAbortFile)
 
         Catch ex As Exception
             m_DtmContext.Tracer.TraceException(MethodBase.GetCurrentMethod(), ex, True)

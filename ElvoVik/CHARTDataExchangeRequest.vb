@@ -17,7 +17,7 @@ Public Class CHARTDataExchangeRequest
     Dim m_CommunicationData As String
    
     Public Sub New(ByVal a_DtmContext As CDtmContext, ByVal a_InvokeId As String, ByVal a_FieldbusFrame As String)
-        Dim CommunicationData As XmlNodeList
+        Dim nodes As XmlNodeList
         m_DtmContext = a_DtmContext
         m_InvokeId = a_InvokeId
 
@@ -28,16 +28,16 @@ Public Class CHARTDataExchangeRequest
         m_TransactionReq.LoadXml(a_FieldbusFrame)
         ' The frame must hold a DataExchangeRequest element with commandNumber and
         ' communicationReference attributes, or the constructor throws.
-        CommunicationData = m_TransactionReq.GetElementsByTagName("DataExchangeRequest")
-        m_CommandNo = Int32.Parse(CommunicationData(0).Attributes.GetNamedItem("commandNumber").Value)
-        m_CommunicationReference = CommunicationData(0).Attributes.GetNamedItem("communicationReference").Value
+        nodes = m_TransactionReq.GetElementsByTagName("DataExchangeRequest")
+        m_CommandNo = Int32.Parse(nodes(0).Attributes.GetNamedItem("commandNumber").Value)
+        m_CommunicationReference = nodes(0).Attributes.GetNamedItem("communicationReference").Value
 
         ' This is matched by qualified name, so the element must use the prefix "fdt". When the
-        ' element is absent, CommunicationData stays Nothing.
-        CommunicationData = m_TransactionReq.GetElementsByTagName("fdt:CommunicationData")
-        If CommunicationData.Count > 0 Then
+        ' element is absent, m_CommunicationData stays Nothing.
+        nodes = m_TransactionReq.GetElementsByTagName("fdt:CommunicationData")
+        If nodes.Count > 0 Then
             '' Not available with Connect
-            m_CommunicationData = CommunicationData(0).Attributes.GetNamedItem("byteArray").Value
+            m_CommunicationData = nodes(0).Attributes.GetNamedItem("byteArray").Value
 
         End If
 
@@ -47,34 +47,34 @@ Public Class CHARTDataExchangeRequest
     ''' request's command number and reference.
     ''' </summary>
     Public Function GetHARTResponse(ByVal a_ResponseData As String, ByVal a_Status As Integer, ByVal a_RespCode As Integer) As String
-        Dim CommunicationData As XmlNodeList
+        Dim nodes As XmlNodeList
 
         Dim HartResponse As XmlDocument = New XmlDocument
         Dim FileInput As StreamReader = New StreamReader(m_DtmContext.AppPath & "\XMLData\HARTDataExchangeResponse.xml")
         HartResponse.LoadXml(FileInput.ReadToEnd())
         FileInput.Close()
-        CommunicationData = HartResponse.GetElementsByTagName("DataExchangeResponse")
-        CommunicationData(0).Attributes.GetNamedItem("commandNumber").Value = m_CommandNo.ToString
-        CommunicationData(0).Attributes.GetNamedItem("communicationReference").Value = m_CommunicationReference
+        nodes = HartResponse.GetElementsByTagName("DataExchangeResponse")
+        nodes(0).Attributes.GetNamedItem("commandNumber").Value = m_CommandNo.ToString
+        nodes(0).Attributes.GetNamedItem("communicationReference").Value = m_CommunicationReference
 
-        CommunicationData = HartResponse.GetElementsByTagName("fdt:CommunicationData")
+        nodes = HartResponse.GetElementsByTagName("fdt:CommunicationData")
         ' Empty response data removes the CommunicationData element altogether instead of sending
         ' an empty byteArray. That element must be a direct child of DataExchangeResponse, or
         ' RemoveChild throws.
         If a_ResponseData = String.Empty Then
             Dim CommunicationRoot As XmlNodeList = HartResponse.GetElementsByTagName("DataExchangeResponse")
-            CommunicationRoot(0).RemoveChild(CommunicationData(0))
+            CommunicationRoot(0).RemoveChild(nodes(0))
         Else
-            CommunicationData(0).Attributes.GetNamedItem("byteArray").Value = a_ResponseData
+            nodes(0).Attributes.GetNamedItem("byteArray").Value = a_ResponseData
         End If
 
 
         ' Status and response code are written as decimal text.
-        CommunicationData = HartResponse.GetElementsByTagName("Status")
-        CommunicationData(0).Attributes.GetNamedItem("deviceStatus").Value = a_Status.ToString
+        nodes = HartResponse.GetElementsByTagName("Status")
+        nodes(0).Attributes.GetNamedItem("deviceStatus").Value = a_Status.ToString
 
-        CommunicationData = HartResponse.GetElementsByTagName("CommandResponse")
-        CommunicationData(0).Attributes.GetNamedItem("value").Value = a_RespCode.ToString
+        nodes = HartResponse.GetElementsByTagName("CommandResponse")
+        nodes(0).Attributes.GetNamedItem("value").Value = a_RespCode.ToString
 
 
         Return HartResponse.OuterXml

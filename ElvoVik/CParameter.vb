@@ -102,13 +102,13 @@ Partial Public Class CParameter
             ' Exactly one item is added per adapter, even an empty one for an unknown type, so
             ' combo index i-1 always matches AdapterInfo(i-1).
             For i As Integer = 1 To m_DtmContext.Communication.AdapterInfo.Length
-                Dim nbr As String = ""
+                Dim adapterName As String = ""
                 If (m_DtmContext.Communication.AdapterInfo(i - 1).type = CGDCComm.TAdapterInterface.CyUSB) Then
-                    nbr = "USB-Adapter Plus (USB: " & m_DtmContext.Communication.AdapterInfo(i - 1).usbNo.ToString & ", HEX: " & m_DtmContext.Communication.AdapterInfo(i - 1).hexPort.ToString & ")"
+                    adapterName = "USB-Adapter Plus (USB: " & m_DtmContext.Communication.AdapterInfo(i - 1).usbNo.ToString & ", HEX: " & m_DtmContext.Communication.AdapterInfo(i - 1).hexPort.ToString & ")"
                 ElseIf (m_DtmContext.Communication.AdapterInfo(i - 1).type = CGDCComm.TAdapterInterface.EzUSB) Then
-                    nbr = "USB/SYSALIX Adapter (USB: " & m_DtmContext.Communication.AdapterInfo(i - 1).usbNo.ToString & ", HEX: " & m_DtmContext.Communication.AdapterInfo(i - 1).hexPort.ToString & ")"
+                    adapterName = "USB/SYSALIX Adapter (USB: " & m_DtmContext.Communication.AdapterInfo(i - 1).usbNo.ToString & ", HEX: " & m_DtmContext.Communication.AdapterInfo(i - 1).hexPort.ToString & ")"
                 End If
-                cbxSelectedAdapter.Items.Add(nbr)
+                cbxSelectedAdapter.Items.Add(adapterName)
             Next
 
             ' A stored index past the list falls back to the first adapter; the change handler

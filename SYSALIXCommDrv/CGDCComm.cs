@@ -461,10 +461,10 @@ namespace SYSALIXCommDrv
             Int32 retVal;
 
             // check if BasicSYSALIX.dll exists in installation directory
-            string Path = GetInstallationPath();
+            string installationPath = GetInstallationPath();
             // The DLL is checked next to this assembly, not through the normal DLL search path, so
             // a copy elsewhere on the path does not count.
-            if (!System.IO.File.Exists(Path + "\\BasicSYSALIX.dll"))
+            if (!System.IO.File.Exists(installationPath + "\\BasicSYSALIX.dll"))
             {
                 throw new System.IO.FileNotFoundException("BasicSYSALIX.dll not found!", "BasicSYSALIX.dll");
             }
@@ -915,8 +915,8 @@ namespace SYSALIXCommDrv
             // Uses the assembly that declares this class, not the process entry assembly, so the
             // path is the folder of this DLL. CodeBase is a URI, so LocalPath turns it back into a
             // file path.
-            Assembly entryAssembly = MethodBase.GetCurrentMethod().DeclaringType.Assembly;
-            uriRootBinDir = new System.Uri(entryAssembly.CodeBase);
+            Assembly declaringAssembly = MethodBase.GetCurrentMethod().DeclaringType.Assembly;
+            uriRootBinDir = new System.Uri(declaringAssembly.CodeBase);
 
             return System.IO.Path.GetDirectoryName(uriRootBinDir.LocalPath);
         }
