@@ -1,6 +1,6 @@
 Imports System.Xml
 
-''' <summary>The rules, branches and error paths that the jobs rest on.</summary>
+''' <summary>The rules, branches and error paths that the uses of the DTM rest on.</summary>
 Public Class Rules
     Inherits DtmTest
 

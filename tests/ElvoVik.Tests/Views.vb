@@ -1,6 +1,6 @@
 Imports C1.Win.C1FlexGrid
 
-''' <summary>The GUI control and its views (jobs 23-26), shown in a window as a frame shows them.</summary>
+''' <summary>The GUI control and its views shown in a window as a frame shows them.</summary>
 Public Class Views
     Inherits DtmTest
 
@@ -18,7 +18,7 @@ Public Class Views
     End Function
 
     <Fact>
-    Public Sub Job23_GuiControl()
+    Public Sub GuiControl()
         Dim dtm As Object = CreateObject("ElvoVik.CDtmMain")
         CType(dtm, Jigfdt.COMInterop.UCOMIPersistStreamInit).InitNew()
         CType(dtm, IDtm).Environment(Tag, m_Frame)
@@ -51,7 +51,7 @@ Public Class Views
     End Sub
 
     <Fact>
-    Public Sub Job24_ParameterView()
+    Public Sub ParameterView()
         Environment.SetEnvironmentVariable("SYSALIX_ADAPTERS", "2")
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Dim view As New CParameter(m_Context)
@@ -91,7 +91,7 @@ Public Class Views
     End Sub
 
     <Fact>
-    Public Sub Job25_DiagnosisView()
+    Public Sub DiagnosisView()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         dtm.SetCommunication(Nothing)
         Dim view As New CDiagnosis(m_Context)
@@ -113,7 +113,7 @@ Public Class Views
     End Sub
 
     <Fact>
-    Public Sub Job26_MonitorView()
+    Public Sub MonitorView()
         Dim child As New TestChild
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Assert.True(dtm.PrivateDialogEnabled(False))

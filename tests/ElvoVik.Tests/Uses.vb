@@ -1,8 +1,8 @@
 Imports System.Xml
 Imports Microsoft.Win32
 
-''' <summary>One test per job of the DTM, each from its start.</summary>
-Public Class Jobs
+''' <summary>One test per use of the DTM, each from its start.</summary>
+Public Class Uses
     Inherits DtmTest
 
     Private Shared Function NewDtmMain(ByVal a_Frame As TestFrame) As Object
@@ -14,14 +14,14 @@ Public Class Jobs
     End Function
 
     <Fact>
-    Public Sub Job01_CreateAndStart()
+    Public Sub CreateAndStart()
         Dim dtm As IDtm = CType(NewDtmMain(m_Frame), IDtm)
         Assert.NotEqual("", dtm.GetFunctions(""))
         Assert.False(dtm.InitNew(""))
     End Sub
 
     <Fact>
-    Public Sub Job02_Configure()
+    Public Sub Configure()
         Dim dtmMain As IDtm = CType(NewDtmMain(m_Frame), IDtm)
         Dim result As Boolean = True
         Dim shown As List(Of String) = WithMessageBoxes(Sub() result = dtmMain.Config(UserInfo))
@@ -36,7 +36,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job03_Information()
+    Public Sub Information()
         Dim info As String = StartDtm(m_Frame, m_Context, False).GetInformation()
         Assert.Contains("name=""SYSALIX Adapter Driver DTM"" vendor=""Jaldeto"" version=""1.0.0.0"" date=""2026-08-01"" descriptor=""Communication DTM", info)
         Assert.Contains("languageId=""1033""", info)
@@ -44,7 +44,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job04_Functions()
+    Public Sub Functions()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context, False)
         Assert.Contains("fdt:name=""Diagnosis"" fdt:functionId=""2"" fdt:label=""Diagnosis""><Status enabled=""1""", dtm.GetFunctions(""))
         Dim changed As Integer = 0
@@ -57,7 +57,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job05_Language()
+    Public Sub Language()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Assert.True(dtm.SetLanguage(1031))
         Assert.Contains("name=""SYSALIX-Adapter-Treiber-DTM""", dtm.GetInformation())
@@ -67,7 +67,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job06_Persistence()
+    Public Sub Persistence()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         m_Context.Communication.CommunicationRetries = 2
         m_Context.Communication.WarmstartDelay = 3000
@@ -100,7 +100,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job07_Channel()
+    Public Sub Channel()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context, False)
         Dim channels As IFdtChannelCollection = dtm.GetChannels()
         Assert.Equal(1, channels.Count)
@@ -118,7 +118,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job08_ChildTopology()
+    Public Sub ChildTopology()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Assert.True(dtm.ValidateAddChild("Device1"))
         dtm.OnAddChild("Device1")
@@ -130,7 +130,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job09_Parameters()
+    Public Sub Parameters()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context, False)
         Assert.False(dtm.SetParameters("", "<FDT/>"))
         dtm.Config(UserInfo)
@@ -140,19 +140,19 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job10_GuiIdentity()
+    Public Sub GuiIdentity()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context, False)
         Assert.Equal(GetType(CDtmGUIControl).GUID, New Guid(dtm.GetActiveXGuid("")))
         Assert.Equal("ElvoVik.CDtmGUIControl", dtm.GetActiveXProgId(""))
     End Sub
 
     <Fact>
-    Public Sub Job11_SupportedProtocols()
+    Public Sub SupportedProtocols()
         Assert.Contains("fdt:protocolId=""" & HartProtocol & """", StartDtm(m_Frame, m_Context).GetSupportedProtocols())
     End Sub
 
     <Fact>
-    Public Sub Job12_SetAndReleaseCommunication()
+    Public Sub SetAndReleaseCommunication()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Assert.True(dtm.SetCommunication(Nothing))
         Assert.Equal(TDtmState.dsCommunicationSet, m_Context.DtmState)
@@ -164,7 +164,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job13_Connect()
+    Public Sub ConnectRequest()
         Dim child As New TestChild
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Connect(dtm, child)
@@ -175,7 +175,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job14_Transactions()
+    Public Sub Transactions()
         Dim child As New TestChild
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         m_Context.Communication.WarmstartDelay = 1000
@@ -202,7 +202,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job15_Disconnect()
+    Public Sub Disconnect()
         Dim child As New TestChild
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Connect(dtm, child)
@@ -216,7 +216,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job16_DeleteAndRelease()
+    Public Sub DeleteAndRelease()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Assert.True(dtm.PrepareToDelete())
         Assert.Equal(TDtmState.dsDestroyed, m_Context.DtmState)
@@ -226,7 +226,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job17_PrivateDialogsFlag()
+    Public Sub PrivateDialogsFlag()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         Assert.True(m_Context.PrivateDialogEnabled)
         Assert.True(dtm.PrivateDialogEnabled(False))
@@ -234,7 +234,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job18_FrameEvents()
+    Public Sub FrameEvents()
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         dtm.OnChildParameterChanged("Device1")
         dtm.OnLockDataSet("Device1", "user")
@@ -245,7 +245,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job19_MessagesThroughTheFrame()
+    Public Sub MessagesThroughTheFrame()
         StartDtm(m_Frame, m_Context, False)
         m_Frame.Answer = "buttonNo"
         Assert.Equal(DialogResult.No, m_Context.ShowMessage("Go on?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2))
@@ -255,7 +255,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job20_TraceLog()
+    Public Sub TraceLog()
         Dim log As String = Path.Combine(InstallFolder, "ElvoVik.log")
         Dim dtm As CFdtInterfaces = StartDtm(m_Frame, m_Context)
         dtm.InitNew()
@@ -264,14 +264,14 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job21_About()
+    Public Sub About()
         Dim dtm As CDtmMain = CType(CreateObject("ElvoVik.CDtmMain"), CDtmMain)
         Dim shown As List(Of String) = WithMessageBoxes(Sub() dtm.AboutDialog())
         Assert.Equal("About SYSALIX Adapter Driver DTM: Developer DTM Version: " & GetType(CDtmMain).Assembly.GetName.Version.ToString, Assert.Single(shown))
     End Sub
 
     <Fact>
-    Public Sub Job22_ComRegistration()
+    Public Sub ComRegistration()
         Dim key As String = "CLSID\" & GetType(CDtmMain).GUID.ToString("B")
         Registry.ClassesRoot.CreateSubKey(key).Close()
         CDtmMain.RegisterFunction(GetType(CDtmMain))
