@@ -1069,8 +1069,8 @@ Public Class CCommunicator
 
             'Build command0 string
             strResponse = strResponse.Insert(0, "FE")
-            strResponse = strResponse.Insert(6, "05")
-            strResponse = strResponse.Insert(8, "05")
+            strResponse = strResponse.Insert(6, NO_OF_REQ_PREAMBLES)
+            strResponse = strResponse.Insert(8, UNIV_CMD_REV)
             strResponse = strResponse.Insert(16, "00")
 
 

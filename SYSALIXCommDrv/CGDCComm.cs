@@ -400,15 +400,15 @@ namespace SYSALIXCommDrv
         };
 
         /// <summary>
-        /// usbName reuses the event timestamp size, 13 characters, as its fixed buffer length; the
-        /// layout must match the native structure exactly.
+        /// usbName is a fixed buffer of 13 characters; the layout must match the native structure
+        /// exactly.
         /// </summary>
         public struct TAdapterInfo
         {       
             public Int32 usbNo;
             public Int32 hexPort;
             public TAdapterInterface type;
-            [MarshalAs(UnmanagedType.ByValTStr, SizeConst = (Int32)SysalixEventProperties.TIMESTAMP_STRING_SIZE)]
+            [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 13)]
             public String usbName;
         };
 
