@@ -16,7 +16,7 @@ Public Class CFdtUserInformation
         Dim userLevelText As String = ""
 
         Dim isAdmin As Boolean = False
-        Dim isOEMDevS As Boolean = False
+        Dim isOemService As Boolean = False
 
         Dim userInfoDocument As New XmlDocument
         ' With no resolver, the input cannot make the parser load external DTDs or entities.
@@ -40,7 +40,7 @@ Public Class CFdtUserInformation
                     m_loginTime = attribute.Value
                 Case "oemService"
                     If attribute.Value.ToUpper = "TRUE" Then
-                        isOEMDevS = True
+                        isOemService = True
                     End If
                 Case "projectName"
                     m_projectName = attribute.Value
@@ -52,7 +52,7 @@ Public Class CFdtUserInformation
         Next
 
         ' oemService outranks administrator, which in turn outranks userLevel.
-        If isOEMDevS Then
+        If isOemService Then
             m_userLevel = TFdtUserlevel.OEM
         ElseIf isAdmin Then
             m_userLevel = TFdtUserlevel.Administrator

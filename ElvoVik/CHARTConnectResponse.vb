@@ -41,7 +41,7 @@ Public Class CHARTConnectResponse
             m_DtmContext.Tracer.TraceException(MethodBase.GetCurrentMethod(), ex, True)
         End Try
     End Sub
-    Public Function GetHARTConnectResponse(ByVal a_SysalixConnectRequest As String) As String
+    Public Function GetHARTConnectResponse(ByVal a_FieldbusFrame As String) As String
 
         Dim ConnectRequest As XmlNodeList
         Dim ConnectResponse As XmlNodeList
@@ -51,7 +51,7 @@ Public Class CHARTConnectResponse
 
             Dim ConnectReq As XmlDocument = New XmlDocument
             ConnectReq.XmlResolver = Nothing
-            ConnectReq.LoadXml(a_SysalixConnectRequest)
+            ConnectReq.LoadXml(a_FieldbusFrame)
             ConnectRequest = ConnectReq.GetElementsByTagName("ConnectRequest")
 
             ' The same recorded document is changed in place on every call. Only fdt:tag differs
